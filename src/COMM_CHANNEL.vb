@@ -908,9 +908,10 @@ Public Class COMM_CHANNEL
 
             Case DEVICE_TYPES.LAN_PORT
                 Try
-                    ' Text and bytes are converted with Encoding.Default here and in devRECEIVE,
-                    ' so both directions use the same code page.
-                    Dim OUTacsi() As Byte = System.Text.Encoding.Default.GetBytes(DATA)
+                    ' Text and bytes are converted with code page 1252 here and in devRECEIVE,
+                    ' the code page of Chr and Asc, so every byte value 0 to 255 goes out and
+                    ' comes back as one character.
+                    Dim OUTacsi() As Byte = System.Text.Encoding.GetEncoding(1252).GetBytes(DATA)
                     STREAM.Write(OUTacsi, 0, OUTacsi.Length)
                     devRETURNCODE = COMM_ERRORS.OK
                     Return COMM_ERRORS.OK
@@ -978,7 +979,7 @@ Public Class COMM_CHANNEL
                         Dim jonBytes() As Byte = New Byte(NoBTr - 1) {}                 'Byte buffer in INSTREAM
 
                         STREAM.Read(jonBytes, 0, NoBTr)
-                        Me.RECEIVEdata = Me.RECEIVEdata & System.Text.Encoding.Default.GetString(jonBytes, 0, jonBytes.Length)
+                        Me.RECEIVEdata = Me.RECEIVEdata & System.Text.Encoding.GetEncoding(1252).GetString(jonBytes, 0, jonBytes.Length)
                     End If
 
 

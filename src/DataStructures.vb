@@ -191,6 +191,13 @@ End Structure
         GET_USBandLAN
     End Enum
 
+    ''' <summary>
+    ''' Slots of INTERFACES.CHANNEL; the start connection uses the first one.
+    ''' </summary>
+    Public Enum CHANNELS
+        LMS_CONNECTOR
+    End Enum
+
     Public Enum _COMM_THREAD_CONTROL
         STOP_EXIT
         ONLINE

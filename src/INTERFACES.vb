@@ -119,7 +119,7 @@ Public Class INTERFACES
         If CONNECTION_TYPE = CONNECTION_TYPE.GET_LAN Or CONNECTION_TYPE = CONNECTION_TYPE.GET_USBandLAN Then
             'SEARCH NET DEVICES
             Dim refBuffer() As Byte = SeachMsgBytes(UDPsearchNAME)
-            udpRep = New IPEndPoint(IPAddress.Broadcast, bPort)
+            udpRep = New IPEndPoint(IPAddress.Parse(My.Settings.UDPsearchADDRESS), bPort)
             Try
                 ' Socket errors are swallowed. This function only ever returns OK, whatever the
                 ' driver or the socket reported.

@@ -27,9 +27,6 @@ Partial Public Class clsDMXface
     Public LCD_DATA As New clsLCD_DATA(LCD_MAX_PAGES)
     Public CHARbuffer(7) As String
 
-    Private Const SMART_CONNECT_PAGE_507 As Integer = 251
-    Private Const SMART_CONNECT_PAGE_508 As Integer = 239
-
     Public XEDITION As Boolean
     Public SerienNummer As String
     Public SerienNummer_programmed As Boolean

@@ -29,7 +29,7 @@ Public Class clsLCD_DATA
     ''' channel low; 9-17 colours, limits and id; 19-38 text. Records fill slots from 0, a trailing
     ''' part under 40 characters is ignored, and the result is always OK.
     ''' </summary>
-    Public Function LCDfromString(ByVal DATA As String, ByVal toINDEX As Integer) As myCONTROL.COMM_ERRORS
+    Public Function LCDfromString(ByVal DATA As String, ByVal toINDEX As Integer) As Global.myCONTROL.COMM_ERRORS
         Dim OBJIDX As Integer = 0
         LCD(toINDEX).Intialize()
         While DATA.Length >= LCD_RX_OBJ_LENGTH
@@ -73,7 +73,7 @@ Public Class clsLCD_DATA
             OBJIDX = OBJIDX + 1
             DATA = Mid(DATA, LCD_RX_OBJ_LENGTH + 1)
         End While
-        Return myCONTROL.COMM_ERRORS.OK
+        Return Global.myCONTROL.COMM_ERRORS.OK
     End Function
 
     ''' <summary>

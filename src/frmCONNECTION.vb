@@ -190,7 +190,7 @@ Public Class frmCONNECTION
         '------------------------------------
         ERR = COMM.CHANNEL(IDX).devOPEN()
         COMM.CHANNEL(IDX).thWAIT_COMPLETE()
-        If ERR <> COMM_ERRORS.NO_ERROR Then
+        If ERR <> COMM_ERRORS.OK Then
             ' Error nodes get no Name, so selecting them matches no case in AfterSelect.
             N = PARENTnode.Nodes.Add("Error:" & COMM.CHANNEL(IDX).STATUStoTEXT(ERR))
             Exit Sub
@@ -202,7 +202,7 @@ Public Class frmCONNECTION
 
         BUSarr = Nothing
         ERR = COMM.CHANNEL(IDX).SCANBUS(20, BUSarr)
-        If ERR <> COMM_ERRORS.NO_ERROR Then
+        If ERR <> COMM_ERRORS.OK Then
             N = PARENTnode.Nodes.Add(COMM.CHANNEL(IDX).STATUStoTEXT(ERR))
         Else
             '------------------------------------
@@ -245,7 +245,7 @@ Public Class frmCONNECTION
         ERR = COMM.CHANNEL(IDX).devOPEN
         DMXface.LCD_SEND_SHUTUP(20)
         DMXface.LCD_SEND_SHUTUP(20)
-        If ERR <> COMM_ERRORS.NO_ERROR Then
+        If ERR <> COMM_ERRORS.OK Then
             MsgBox("Connect:" & COMM.CHANNEL(IDX).STATUStoTEXT(ERR))
             Exit Sub
         End If
