@@ -323,14 +323,14 @@ Public Class INTERFACES
 
 
     ''' <summary>
-    ''' If the address is already present, the existing index is returned. Otherwise the entry goes
-    ''' into slot countALL and its index is returned. Example: with 2 USB devices, the new entry is
-    ''' slot 2 and 2 is returned. This requires a free slot and non-Nothing entries.
+    ''' If the address is already present with that port, the existing index is returned. Otherwise
+    ''' the entry goes into slot countALL and its index is returned. Example: with 2 USB devices,
+    ''' the new entry is slot 2 and 2 is returned. This requires a free slot and non-Nothing entries.
     ''' </summary>
     Public Function addIPADDRESS(ByVal IPaddress As String, ByVal PORT As Integer) As Integer
         Dim tmpCOUNTER As Integer
         For tmpCOUNTER = 0 To CHANNEL.Count - 1
-            If CHANNEL(tmpCOUNTER).IPADDRESS = IPaddress Then
+            If CHANNEL(tmpCOUNTER).IPADDRESS = IPaddress AndAlso CHANNEL(tmpCOUNTER).PORT = PORT Then
                 Return (tmpCOUNTER)
             End If
         Next

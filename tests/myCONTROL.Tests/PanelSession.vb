@@ -137,6 +137,23 @@ Public Class PanelSession
     End Sub
 
     ''' <summary>
+    ''' Picks a node of a tree with the mouse.
+    ''' </summary>
+    Public Shared Sub PICK(ByVal NODE As TreeNode)
+        GetType(TreeView).GetMethod("OnAfterSelect", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(NODE.TreeView, {New TreeViewEventArgs(NODE, TreeViewAction.ByMouse)})
+    End Sub
+
+    ''' <summary>
+    ''' Clicks "Verbinden" and waits until the scan has listed what answered.
+    ''' </summary>
+    Public Function SCAN() As frmCONNECTION
+        CLICK(FORM.lbConnect)
+        Dim DIALOG As frmCONNECTION = Application.OpenForms.OfType(Of frmCONNECTION).First
+        WAIT(Function() Not DIALOG.Timer1.Enabled)
+        Return DIALOG
+    End Function
+
+    ''' <summary>
     ''' Runs ACTION, closes the message box it shows as a user would and returns its text.
     ''' </summary>
     Public Shared Function CLOSEmessage(ByVal ACTION As Action) As String
