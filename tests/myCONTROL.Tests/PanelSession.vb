@@ -55,7 +55,7 @@ Public Class PanelSession
         For Each OPENform As Form In Application.OpenForms.Cast(Of Form).ToArray
             If OPENform IsNot FORM Then OPENform.Dispose()
         Next
-        FORM.Close()
+        If Not FORM.IsDisposed Then FORM.Close()
         FORM.Dispose()
         WAIT(Function() COMM_THREAD_STATUS = _COMM_THREAD_CONTROL.STOP_EXIT)
         HOST.STOP()
