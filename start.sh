@@ -5,8 +5,8 @@
 # user settings from, the user.config of the program's location.
 set -e
 cd "$(dirname "$0")"
-dotnet build -v q src/myCONTROL.vbproj
-dotnet build -v q stubs/Controller/Controller.vbproj
+dotnet build -v q -clp:ErrorsOnly src/myCONTROL.vbproj
+dotnet build -v q -clp:ErrorsOnly stubs/Controller/Controller.vbproj
 EXE="$PWD/src/bin/Debug/net48/myCONTROL.exe"
 CONF=~/.local/share/myCONTROL/myCONTROL.exe_Url_$(printf 'file://%s' "$EXE" | sha1sum | cut -c1-40)
 mkdir -p "$CONF"
@@ -22,10 +22,11 @@ cat > "$CONF/user.config" <<'XML'
   </userSettings>
 </configuration>
 XML
-mono stubs/Controller/bin/Debug/net48/Controller.exe &
 if [ -z "$DISPLAY" ]; then
     Xvfb :99 -screen 0 1024x768x24 &
     export DISPLAY=:99
-    sleep 2
 fi
-MONO_IOMAP=all mono "$EXE"
+# The program starts once the stand-in is up; the stand-in keeps this console, where a typed line
+# such as "2 0 120" sets an input.
+(sleep 2; MONO_IOMAP=all mono "$EXE") &
+exec mono stubs/Controller/bin/Debug/net48/Controller.exe
