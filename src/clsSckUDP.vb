@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' UDP socket of the network search. Bind opens it on a local port (0 takes any free one) and
 ''' closes the one opened before; every datagram that arrives raises DataArrival until Close.

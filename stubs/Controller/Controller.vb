@@ -3,11 +3,6 @@
 ' answers the network search on UDP port 50001 of 127.0.0.1, and keeps the controller's state
 ' (channels, outputs, inputs, scenes, programs, triggers, memory pages, clock), which it loads at
 ' start from its data file (controller.txt) and which the commands read and change.
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 ''' <summary>
 ''' The controller: its state and its answers to the commands.

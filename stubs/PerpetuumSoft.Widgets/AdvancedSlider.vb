@@ -1,8 +1,6 @@
 ' Stand-in for the slider of the commercial PerpetuumSoft.Widgets library, which no package
 ' registry serves. It holds only the members myCONTROL uses: a horizontal bar with a knob that a
 ' mouse press or drag moves between Minimum and Maximum.
-Imports System.Drawing
-Imports System.Windows.Forms
 
 Public Enum Orientation
     Horizontal

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Jobs 2 and 3: connecting from the scan and by IP address and port.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Runs the program's main window against the controller stand-in, as a user would use it: every
 ''' test body runs on the one UI thread of the run and pumps the window messages while it waits.

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' A peer on 127.0.0.1 that takes one link and answers each request it reads with the next of the
 ''' given raw replies, and with nothing once they are used up. It keeps the bytes it received.

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' The frame reader of COMM_CHANNEL.
 ''' </summary>

@@ -1,5 +1,3 @@
-Imports System.IO
-
 ''' <summary>
 ''' Job 1: the start, with and without a saved connection.
 ''' </summary>
