@@ -105,7 +105,7 @@ Public Class clsKONVERSIONS_TABELLE
             INDEX = Asc(CHANNELS(1))
             If INDEX > 0 Then
                 If CHANNELS(0) = "I" Then
-                    If INDEX < 24 Then
+                    If INDEX <= 24 Then
                         If INDEX <= refDMXface.INPORT.Count Then
                             refDMXface.INPORT(INDEX - 1).PLUGIN = Me
                             sCHANS = sCHANS & "I" & Chr(INDEX)

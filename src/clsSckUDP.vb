@@ -29,11 +29,17 @@ Public Class clsSckUDP
         Dim CLIENT As UdpClient = RESULT.AsyncState
         Try
             DATA = CLIENT.EndReceive(RESULT, FROM)
-            CLIENT.BeginReceive(AddressOf RECEIVED, CLIENT)
         Catch
             ' The socket was closed.
             Exit Sub
         End Try
+        ' The next receive starts after the handler, so datagrams are handled one at a time and in
+        ' the order they arrived.
         RaiseEvent DataArrival(DATA.Length, DATA)
+        Try
+            CLIENT.BeginReceive(AddressOf RECEIVED, CLIENT)
+        Catch
+            ' The socket was closed.
+        End Try
     End Sub
 End Class

@@ -209,6 +209,20 @@ Public Class ConversionTableTests
         Assert.Equal(0, UNKNOWN.FUNKTION)
         Assert.Equal("21 ", UNKNOWN.getTEXTfromVALUE(21))
     End Sub
+
+    <Fact>
+    Public Sub ChannelReferences_BindChannelsInputsAndBusInputs_AndDropInput24OnAControllerWithFewerInputs()
+        Dim D As New clsDMXface
+        D.INITIALIZE()
+        D.DMX_LIMIT_8BIT = 16
+        ReDim D.INPORT(7)
+        Dim T As New clsKONVERSIONS_TABELLE With {.CHANNELS = "D" & Chr(1) & "I" & Chr(2) & "I" & Chr(24) & "I" & Chr(25)}
+        T.SETchannelREFERENCES(D)
+        Assert.Same(T, D.DMX_Channels(0).PLUGIN)
+        Assert.Same(T, D.INPORT(1).PLUGIN)
+        Assert.Same(T, D.BUSINPORT(0).PLUGIN)
+        Assert.Equal("D" & Chr(1) & "I" & Chr(2) & "I" & Chr(25), T.CHANNELS)
+    End Sub
 End Class
 
 ''' <summary>
