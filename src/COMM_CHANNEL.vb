@@ -241,7 +241,8 @@ Public Class COMM_CHANNEL
         Dim rollingLEN As Integer = 0       'Rolling length of currentFRAme           
         Dim RXstate As TX_STATUS = TX_STATUS.waitSTX 'wait begin
 
-        ' Both arrays hold indices 0 to toADDRESS, one slot per reply frame.
+        ' Both arrays hold indices 0 to toADDRESS, one slot per reply frame; a further frame
+        ' start adds a slot.
         ReDim BUSRESPONSE(toADDRESS)              'BUSaddresssen 0...toADR durchfragen
         ReDim FROMADR(toADDRESS)                  'speicher für die addresse (gleichrangig zu response)
         Me.RECEIVEdata = ""
@@ -304,11 +305,13 @@ Public Class COMM_CHANNEL
                             ' indexes slot 0. Each frame start claims the next slot in BUSRESPONSE
                             ' and FROMADR.
                             readcount += 1
+                            If readcount > UBound(FROMADR) Then ReDim Preserve BUSRESPONSE(readcount), FROMADR(readcount)
                             rollingREAD = Mid(rollingREAD, 2)
                             RXstate = TX_STATUS.waitLEN8
 
                         ElseIf AscW(rollingREAD.Chars(0)) = &H1 Then  '16 Bit Long Frame
                             readcount += 1
+                            If readcount > UBound(FROMADR) Then ReDim Preserve BUSRESPONSE(readcount), FROMADR(readcount)
                             rollingREAD = Mid(rollingREAD, 2)
                             RXstate = TX_STATUS.waitLEN16low
                         Else
@@ -344,10 +347,10 @@ Public Class COMM_CHANNEL
                         RXstate = TX_STATUS.waitDATA
 
                     Case TX_STATUS.waitDATA
-                        ' Data ends at the first 0x03 byte; rollingLEN does not bound it. The 0x03
-                        ' stays in the buffer, and on the next pass waitSTX drops it as a
-                        ' non-start byte.
-                        If AscW(rollingREAD.Chars(0)) = &H3 Then
+                        ' The length counts both addresses, so the data ends after rollingLEN - 2
+                        ' bytes, whatever their values. The 0x03 after it stays in the buffer, and
+                        ' on the next pass waitSTX drops it as a non-start byte.
+                        If Len(BUSRESPONSE(readcount)) >= rollingLEN - 2 Then
                             'Ende der Antwort erkannt:=>
                             RXstate = TX_STATUS.waitSTX
                         Else
@@ -381,7 +384,7 @@ Public Class COMM_CHANNEL
                 BUSdevices.BUSADDRESS(DevID) = FROMADR(DevID)                    'BusADDRESS
 
                 PidFound = False
-                If Not BUSRESPONSE(DevID).Length < 2 Then
+                If Not Len(BUSRESPONSE(DevID)) < 2 Then
                     ' A reply that ends in 0x95 followed by one byte carries a product code. For
                     ' example, "ABC" & Chr(&H95) & Chr(7) gives the name "ABC" and product code 7.
                     strMARK = Mid(BUSRESPONSE(DevID), BUSRESPONSE(DevID).Length - 1, 1)
@@ -402,7 +405,7 @@ Public Class COMM_CHANNEL
                 End If
 
                 'gefundenes Device verwerten: je nach infoID und Productcode und Device Name DEVICENAME zuordnen.
-                BUSdevices.DEVICENAME(DevID) = Replace(BUSdevices.DEVICENAME(DevID), Chr(0), "").Trim
+                BUSdevices.DEVICENAME(DevID) = Trim(Replace(BUSdevices.DEVICENAME(DevID), Chr(0), ""))
 
             Next
 
@@ -1104,6 +1107,8 @@ Public Class COMM_CHANNEL
                         ElseIf AscW(Me.RECEIVEdata.Chars(0)) = &H1 Then    'if STX and wait for 16 Bit LEN
                             RXSTp = TX_STATUS.waitLEN16low
                             Me.RECEIVEdata = Mid(Me.RECEIVEdata, 2)
+                        Else
+                            Me.RECEIVEdata = Mid(Me.RECEIVEdata, 2)         'verwerfe zeichen
                         End If
 
                     Case TX_STATUS.waitLEN8                             'wait for response to send command

@@ -101,7 +101,7 @@ Public Class INTERFACES
                                     CHANNEL(countALL).DEVICEtype = DEVICE_TYPES.USB
                                     CHANNEL(countALL).usbINDEX = tmpCTR
                                     USB_COUNT += 1
-                                    If countALL > CHANNEL.Count Then
+                                    If countALL >= CHANNEL.Count Then
                                         MsgBox("Es können nicht alle Geräte angezeigt werden, zuviele Verbindungen!")
                                         Return COMM_ERRORS.OK
                                     End If
@@ -349,7 +349,7 @@ Public Class INTERFACES
         For tmpCTR = 0 To COMMANDS.Length - 1
             cmd += COMMANDS(tmpCTR) & vbCrLf
         Next
-        pwd = " " 'default
+        If pwd = "" Then pwd = " " 'default
         ' Layout: the 10-byte prefix, then the "PW" line, then one CRLF-terminated line per code.
         cmd = "PW" & pwd & vbCrLf & cmd
         Dim cmdBytes As Byte() = System.Text.Encoding.ASCII.GetBytes(cmd)

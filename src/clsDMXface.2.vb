@@ -539,7 +539,7 @@ Partial Public Class clsDMXface
         Dim SENDstr As String = "K"
         Dim RCVstr As String = ""
         '
-        If DMXchannelnumber >= 0 And DMXchannelnumber <= 255 Then
+        If DMXchannelnumber >= 1 And DMXchannelnumber <= 255 Then
             '
             '  new DMX Channel DES
             '------------------------
@@ -550,7 +550,7 @@ Partial Public Class clsDMXface
                 Return myCOMM.SEND(SENDstr, RCVstr, 200, myBUSADDRESS)
             End If
         End If
-        ' A channel or value outside 0 to 255 is rejected without sending.
+        ' A channel outside 1 to 255 or a value outside 0 to 255 is rejected without sending.
         Return COMM_ERRORS.Invalid_DMX_Channel_Number
     End Function
     ''' -----------------------------------------------------------------------------

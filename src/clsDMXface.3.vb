@@ -84,10 +84,10 @@ Partial Public Class clsDMXface
         If Number < TRIGGER.Count Then
             ' Pad the fixed-width fields so the frame keeps its layout: 2+4+3+3+1+1+9+1+8+17 = 49
             ' data bytes after the command and index.
-            FILLUPCHAR(TRIGGER(Number).MIDI, CStr(0), 3)
-            FILLUPCHAR(TRIGGER(Number).IRCODE, CStr(0), 9)
-            FILLUPCHAR(TRIGGER(Number).SERIAL, CStr(0), 17)
-            FILLUPCHAR(TRIGGER(Number).DALI, CStr(0), 3)
+            TRIGGER(Number).MIDI = FILLUPCHAR(TRIGGER(Number).MIDI, Chr(0), 3)
+            TRIGGER(Number).IRCODE = FILLUPCHAR(TRIGGER(Number).IRCODE, Chr(0), 9)
+            TRIGGER(Number).SERIAL = FILLUPCHAR(TRIGGER(Number).SERIAL, Chr(0), 17)
+            TRIGGER(Number).DALI = FILLUPCHAR(TRIGGER(Number).DALI, Chr(0), 3)
 
             B &= Chr(TRIGGER(Number).INPORTnumber)
             B &= Chr(TRIGGER(Number).INPORTvalue)
@@ -249,14 +249,14 @@ Partial Public Class clsDMXface
 
     Public Function createTRIGGERfromFILESTRING(ByRef FILEstring As String, ByRef TRIGGERNR As Integer) As COMM_ERRORS
         ' A line with "TRG:" carries no index, so the caller's TRIGGERNR is used and must not be
-        ' negative. Otherwise the index comes from characters 4 to 7.
+        ' negative. Otherwise the index comes from characters 4 to 7. The data follows the colon.
         If InStr(FILEstring, "TRG:") Then
             If TRIGGERNR < 0 Then Return COMM_ERRORS.Invalid_Index
         Else
             TRIGGERNR = Val("&H" & Mid$(FILEstring, 4, 4))
         End If
         Dim BUF() As Integer = Nothing
-        ARRAYfromHEXstring(Mid$(FILEstring, 9), BUF, -1)
+        ARRAYfromHEXstring(Mid$(FILEstring, InStr(FILEstring, ":") + 1), BUF, -1)
 
         ' An index past the array changes nothing and still returns OK.
         If TRIGGER.Count > TRIGGERNR Then

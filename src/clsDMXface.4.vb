@@ -129,7 +129,7 @@ Partial Public Class clsDMXface
             LOAD_TEXT_PAGE = myCOMM.SEND("F" & Chr(PAGEnr >> 8) & Chr(PAGEnr And 255), Rxtext, 100, myBUSADDRESS)
         End If
         If LOAD_TEXT_PAGE <> COMM_ERRORS.OK Then Exit Function
-        If Rxtext.Chars(0) = Chr(255) Then TEXTDATA = 0 Else TEXTDATA = Rxtext : REMOVE_CMD_REFLECT(TEXTDATA)
+        If Rxtext = "" OrElse Rxtext.Chars(0) = Chr(255) Then TEXTDATA = "" Else TEXTDATA = Rxtext : REMOVE_CMD_REFLECT(TEXTDATA)
         Return COMM_ERRORS.OK
     End Function
     Public Function SAVE_TEXT_PAGE(ByVal PAGEnr As Integer, ByRef TEXTDATA As String) As COMM_ERRORS
@@ -307,7 +307,7 @@ Partial Public Class clsDMXface
     End Function
     Public Function createPROGRAMfromFILEstring(ByRef FILESTRING As String, ByRef PROGRAMNR As Integer) As COMM_ERRORS
         ' A "PRG:" header carries no number, so the caller's PROGRAMNR is used. Otherwise the
-        ' number is parsed as hex and handed back through ByRef.
+        ' number is parsed as hex and handed back through ByRef. The data follows the colon.
         If InStr(FILESTRING, "PRG:") <> 0 Then
             If PROGRAMNR < 0 Then Return COMM_ERRORS.Invalid_Index
         Else
@@ -318,7 +318,7 @@ Partial Public Class clsDMXface
         If PROGRAMNR > DMXface.PROGRAM.Count - 1 Then Return COMM_ERRORS.OK
 
         Dim HX() As Integer = Nothing
-        ARRAYfromHEXstring(Mid(FILESTRING, 9), HX, -1)
+        ARRAYfromHEXstring(Mid(FILESTRING, InStr(FILESTRING, ":") + 1), HX, -1)
         ' The program is cleared before the length check, so a data length other than 16, 24 or 48
         ' values leaves it empty and still returns OK.
         PROGRAM(PROGRAMNR).CLEAR()
@@ -452,15 +452,17 @@ Partial Public Class clsDMXface
             INPORT(bpos).ANALOG = STRtoBYTE(recstr, 17 + bpos)
         Next
         ' Only the first two bus inputs of each group of eight carry analog values, in reply bytes
-        ' 25 to 32. BUSINPORT needs at least 26 entries here.
-        BUSINPORT(0).ANALOG = STRtoBYTE(recstr, 25)
-        BUSINPORT(1).ANALOG = STRtoBYTE(recstr, 26)
-        BUSINPORT(8).ANALOG = STRtoBYTE(recstr, 27)
-        BUSINPORT(9).ANALOG = STRtoBYTE(recstr, 28)
-        BUSINPORT(16).ANALOG = STRtoBYTE(recstr, 29)
-        BUSINPORT(17).ANALOG = STRtoBYTE(recstr, 30)
-        BUSINPORT(24).ANALOG = STRtoBYTE(recstr, 31)
-        BUSINPORT(25).ANALOG = STRtoBYTE(recstr, 32)
+        ' 25 to 32. When BUSINPORT is not empty it must hold at least 26 entries.
+        If BUSINPORT.Length > 0 Then
+            BUSINPORT(0).ANALOG = STRtoBYTE(recstr, 25)
+            BUSINPORT(1).ANALOG = STRtoBYTE(recstr, 26)
+            BUSINPORT(8).ANALOG = STRtoBYTE(recstr, 27)
+            BUSINPORT(9).ANALOG = STRtoBYTE(recstr, 28)
+            BUSINPORT(16).ANALOG = STRtoBYTE(recstr, 29)
+            BUSINPORT(17).ANALOG = STRtoBYTE(recstr, 30)
+            BUSINPORT(24).ANALOG = STRtoBYTE(recstr, 31)
+            BUSINPORT(25).ANALOG = STRtoBYTE(recstr, 32)
+        End If
         For bpos = 0 To NRofCHANNELS - 1
             DMX_Channels(bpos).VALUE = STRtoBYTE(recstr, 33 + bpos)
         Next

@@ -349,11 +349,11 @@ Partial Public Class clsDMXface
             End If
 
             If myresp.Length >= 6 Then
-                ' The weights are 65535 and 255, so bytes 1, 2 and 3 give 65535 + 510 + 3 = 66048.
-                FLASH_WRITES = STRtoBYTE(myresp, 4) * &HFFFF + STRtoBYTE(myresp, 5) * &HFF + STRtoBYTE(myresp, 6)
+                ' The weights are 65536 and 256, so bytes 1, 2 and 3 give 65536 + 512 + 3 = 66051.
+                FLASH_WRITES = STRtoBYTE(myresp, 4) * &H10000 + STRtoBYTE(myresp, 5) * &H100 + STRtoBYTE(myresp, 6)
             ElseIf myresp.Length >= 5 Then
                 ' A 5-character reply carries no low byte, so only bytes 4 and 5 are counted.
-                FLASH_WRITES = STRtoBYTE(myresp, 4) * &HFFFF + STRtoBYTE(myresp, 5) * &HFF
+                FLASH_WRITES = STRtoBYTE(myresp, 4) * &H10000 + STRtoBYTE(myresp, 5) * &H100
             End If
         End If
         Return result
@@ -438,8 +438,8 @@ Partial Public Class clsDMXface
 
         ONOFF = ONOFF And 1
 
-        ' Outputs 0 to 23 are accepted. OUTPORT is updated only on a successful send.
-        If OUTPORTnr < 0 Or OUTPORTnr > 23 Then Return COMM_ERRORS.Invalid_Index
+        ' Only the device's outputs are accepted. OUTPORT is updated only on a successful send.
+        If OUTPORTnr < 0 Or OUTPORTnr > OUTPORT.Length - 1 Then Return COMM_ERRORS.Invalid_Index
         Dim RESULT As COMM_ERRORS = myCOMM.SEND("v" + Chr(OUTPORTnr) + Chr(ONOFF), myresp, 100, myBUSADDRESS)
 
         If RESULT = COMM_ERRORS.OK Then
@@ -541,7 +541,7 @@ Partial Public Class clsDMXface
         Dim resp As String = ""
         Dim RESULT As COMM_ERRORS = myCOMM.SEND("i" + Chr(2), resp, 100, myBUSADDRESS)
         If RESULT = COMM_ERRORS.OK Then
-
+            If resp = "" Then Return COMM_ERRORS.Non_Expected_Data_Received
             IRSTATUS = Asc(resp(0))
         End If
         Return RESULT
@@ -745,7 +745,7 @@ Partial Public Class clsDMXface
             ' When the port-2 query fails, DALI is checked before MIDI. DALI derives port 2 from
             ' the "2" setup reply, and MIDI sets mode 30 with everything else zero.
             If DALI = 1 Then
-                If myCOMM.SEND("2" + vbNullChar, RESULT, 100, myBUSADDRESS) = COMM_ERRORS.OK Then
+                If myCOMM.SEND("2" + vbNullChar, RESULT, 100, myBUSADDRESS) = COMM_ERRORS.OK AndAlso RESULT.Length >= 2 Then
                     SETUP.SerialPort2_PARITY = 0
                     SETUP.SerialPort2_BAUD = 0
                     ' The start channel is stored one higher than the device byte, so 0 gives 1.

@@ -213,7 +213,9 @@ Partial Public Class clsDMXface
             OUTD += "SYN:" & Name & vbCrLf
             OUTD += "SYA:" & BYTEtoHEX8(.BUSaddress) & vbCrLf
             OUTD += "RS2:" & BYTEtoHEX8(.SerialPort1_PARITY) & BYTEtoHEX8(.SerialPort1_BAUD)
-            OUTD += Chr(0) & Chr(0) & Chr(0)
+            OUTD += BYTEtoHEX8(.SerialPort1_MODE)
+            OUTD += BYTEtoHEX8(.SerialPort1_DMXSTART And &HFF) & BYTEtoHEX8(.SerialPort1_DMX_WINDOW And &HFF)
+            OUTD += BYTEtoHEX8((.SerialPort1_DMXSTART >> 8) And &HFF)
             OUTD += vbCrLf
             OUTD += "SP2:" & BYTEtoHEX8(.SerialPort2_PARITY) & BYTEtoHEX8(.SerialPort2_BAUD)
             OUTD += BYTEtoHEX8(.SerialPort2_MODE)
@@ -404,13 +406,14 @@ Partial Public Class clsDMXface
             .NW_SUBNET = STRP(3)
 
             For i As Integer = 0 To 6
-                ' Socket blocks start at field 12, after the common part.
-                For n As Integer = 12 To STRP.Length
+                ' Socket blocks start at field 12, after the common part; a label is followed by
+                ' its four fields.
+                For n As Integer = 12 To STRP.Length - 5
                     If STRP(n) = "SOCK" & i Then
                         .NW_SOCKET_MODE(i) = Val(STRP(n + 1))
                         .NW_SOCKET_DATADEST(i) = Val(STRP(n + 2))
                         .NW_SOCKET_IP(i) = STRP(n + 3)
-                        .NW_SOCKET_PORT(i) = STRP(n + 4)
+                        .NW_SOCKET_PORT(i) = Val(STRP(n + 4))
                         Exit For
                     End If
                 Next n

@@ -264,7 +264,7 @@ Partial Public Class clsDMXface
         End If
 
 
-        Return 0
+        Return RESULT
     End Function
     ''' <summary>
     ''' Only the local tables are reset. Nothing is sent to the device.
@@ -594,6 +594,7 @@ Partial Public Class clsDMXface
 
     End Sub
     Public Function LCD_SEND_SHUTUP(ByVal offTIME As Integer) As COMM_ERRORS
+        If IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
         ' Does nothing outside ECP mode and reports OK.
         If myCOMM.ECPmode = False Then Return COMM_ERRORS.OK
 

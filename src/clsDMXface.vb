@@ -121,8 +121,8 @@ Partial Public Class clsDMXface
         DEST.OUTPORT2_mask = SOURCE.OUTPORT2_mask
         DEST.OUTPORT2_value = SOURCE.OUTPORT2_value
         copyARRAYdata(SOURCE.RESERVED, DEST.RESERVED, 0, 0, -1)
-        ' After this assignment both scenes refer to the same RESERVED array.
-        DEST.RESERVED = SOURCE.RESERVED
+        ' DEST gets its own copy, so a later change of one scene leaves the other's bytes alone.
+        DEST.RESERVED = SOURCE.RESERVED.Clone
         DEST.IRsequence = SOURCE.IRsequence
         DEST.BIG_SCENE_FLAGS = SOURCE.BIG_SCENE_FLAGS
         ' The loop runs over DEST's length, so SOURCE.TIMER_CALLS must be at least as long.
@@ -172,7 +172,7 @@ Partial Public Class clsDMXface
                 End If
                 INhalt = Mid(INhalt, 3)
             Next
-            If INhalt.Length < 11 Then Return COMM_ERRORS.Non_Expected_Data_Received
+            If INhalt.Length < 13 Then Return COMM_ERRORS.Non_Expected_Data_Received
             .FADEtime = Asc(INhalt.Chars(0))
             ' Output masks and values are ORed in, so outputs set by earlier scenes stay set.
             .OUTPORTmask = .OUTPORTmask Or Asc(INhalt.Chars(1))
@@ -237,7 +237,7 @@ Partial Public Class clsDMXface
                 RetString = Mid(RetString, 3)
             Next
             ' When this returns, the channel values above have already been overwritten.
-            If RetString.Length < 11 Then Return -1
+            If RetString.Length < 13 Then Return -1
             .FADEtime = Asc(RetString.Chars(0))
             .OUTPORTmask = Asc(RetString.Chars(1))
             .OUTPORTvalue = Asc(RetString.Chars(2))
@@ -271,7 +271,7 @@ Partial Public Class clsDMXface
                 ' device reported the flag.
                 hw = Me.myCOMM.SEND("S" & Chr(0) & Chr(1) & Chr(Number + 1), RetString, 500, Me.myBUSADDRESS)
                 If hw <> COMM_ERRORS.OK Then Return hw
-                SCENE_READ_FLAGS_AND_DATA(Number, RetString)
+                Return SCENE_READ_FLAGS_AND_DATA(Number, RetString)
             Else
                 .BIG_SCENE_FLAGS = 0
             End If

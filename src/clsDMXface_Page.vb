@@ -109,9 +109,9 @@ Partial Public Class clsDMXface
 
       If Information.IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
 
-      ' One page holds 32 four-character records, so (Count >> 5) + 1 pages are built. 40
-      ' elements give 2 pages, and exactly 32 also give 2, the second one written as all zeros.
-      Dim PAGEdata(DATA_ARRAY.ELEMENT.Count >> 5) As String
+      ' One page holds 32 four-character records. Both pages that getELEMENTSfromMEMORY reads are
+      ' always written, so a shorter list also clears the records of a longer one before it.
+      Dim PAGEdata(1) As String
 
       For COUNTER = 0 To PAGEdata.Length - 1
          PAGEdata(COUNTER) = ""
@@ -298,6 +298,8 @@ Partial Public Class clsDMXface
                   CommandStr = "OI" & Chr(.ELEM_NR) & "N"  'INPORT
                Case _ELEMENT_TYPES.TRIGGER
                   CommandStr = "OT" & Chr(.ELEM_NR) & "N"  'TRIGGER
+               Case Else
+                  Continue For                             'no name to read
             End Select
 
             'Name des Elements lesen
@@ -435,9 +437,11 @@ Partial Public Class clsDMXface
       If err = COMM_ERRORS.OK Then
          'Füllwert auffüllen
          If Not Len(ReceivedData) < 16 Then
-            ' A reply shorter than 16 characters leaves DMXvalues unchanged while OK is still
-            ' returned; longer replies are cut to 16.
+            ' A reply shorter than 16 characters leaves DMXvalues unchanged and is reported;
+            ' longer replies are cut to 16.
             DMXvalues = Mid(ReceivedData, 1, 16)
+         Else
+            err = COMM_ERRORS.Non_Expected_Data_Received
          End If
       End If
 
@@ -577,24 +581,25 @@ Partial Public Class clsDMXface
       Dim ReceivedData As String = ""
       Dim timeSTRING As String = ""
       Dim WEEKDAYnr As Integer
+      Dim NOWtime As Date = Date.Now                'one instant for every field
 
       If Information.IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
 
       ' Each field is sent as packed BCD: the decimal digits are read as hex, so 45 seconds
       ' becomes &H45 (69). Minute, hour, day, month and year below follow the same rule.
-      timeSTRING = Chr(Val("&H" & Date.Now.Second.ToString))
-      timeSTRING = timeSTRING & Chr(Val("&H" & Date.Now.Minute.ToString))
-      timeSTRING = timeSTRING & Chr(Val("&H" & Date.Now.Hour.ToString))
+      timeSTRING = Chr(Val("&H" & NOWtime.Second.ToString))
+      timeSTRING = timeSTRING & Chr(Val("&H" & NOWtime.Minute.ToString))
+      timeSTRING = timeSTRING & Chr(Val("&H" & NOWtime.Hour.ToString))
       ' DayOfWeek counts Sunday as 0; it is remapped to 7 so the week runs from Monday 1 to
       ' Sunday 7.
-      WEEKDAYnr = Date.Now.DayOfWeek
+      WEEKDAYnr = NOWtime.DayOfWeek
       If WEEKDAYnr = DayOfWeek.Sunday Then WEEKDAYnr = 7
       timeSTRING = timeSTRING & Chr(WEEKDAYnr)
-      timeSTRING = timeSTRING & Chr(Val("&H" & Date.Now.Day))
-      timeSTRING = timeSTRING & Chr(Val("&H" & Date.Now.Month))
+      timeSTRING = timeSTRING & Chr(Val("&H" & NOWtime.Day))
+      timeSTRING = timeSTRING & Chr(Val("&H" & NOWtime.Month))
       ' WEEKDAYnr is reused for the year; 2024 becomes 24 and then &H24, and a result below
       ' zero is clamped to 0.
-      WEEKDAYnr = Date.Now.Year
+      WEEKDAYnr = NOWtime.Year
       If WEEKDAYnr > 99 Then WEEKDAYnr = WEEKDAYnr - 2000
       If WEEKDAYnr < 0 Then WEEKDAYnr = 0
       timeSTRING = timeSTRING & Chr(Val("&H" & WEEKDAYnr))
@@ -714,10 +719,9 @@ Partial Public Class clsDMXface
    ' REMOVES zero and BLANK characters
    Private Function TRIM_SP(ByVal INDATA As String) As String
 
-      ' Spaces are trimmed before Chr(0) is removed, so spaces next to zero characters can
-      ' remain: "AB " followed by two Chr(0) gives "AB ".
-      INDATA = Trim(INDATA)
+      ' Chr(0) is removed before the spaces are trimmed: "AB " followed by two Chr(0) gives "AB".
       INDATA = Replace(INDATA, Chr(0), "")
+      INDATA = Trim(INDATA)
 
       TRIM_SP = INDATA
 
@@ -874,8 +878,9 @@ Partial Public Class clsDMXface
 
       'get ressources laenge
       BUFFERlength = destARRAY.Length
-      ' The count is the destination length, lowered to nrOFbytes when that is positive;
-      ' Array.Copy throws if either array is too short for it.
+      ' The count is the room from writePOSindex to the end of the destination, lowered to
+      ' nrOFbytes when that is positive; Array.Copy throws if the source is too short for it.
+      BUFFERlength -= writePOSindex
       If nrOFbytes > 0 Then
          If nrOFbytes < BUFFERlength Then
             BUFFERlength = nrOFbytes

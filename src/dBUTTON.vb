@@ -140,9 +140,9 @@ Public Class dBUTTON
             ' image is shown.
             If (_OFFimageFILE <> "") Then
                 Try
-                    Dim temp As New Filestream((DATAPATH & "\" & _OFFimageFILE), FileMode.Open, FileAccess.Read)
-                    _OFFimage = Image.FromStream(temp)
-                    temp.Close()
+                    Using temp As New Filestream((DATAPATH & "\" & _OFFimageFILE), FileMode.Open, FileAccess.Read)
+                        _OFFimage = New Bitmap(Image.FromStream(temp))
+                    End Using
                 Catch ex As Exception
                     _OFFimage = Nothing
                 End Try
@@ -162,9 +162,9 @@ Public Class dBUTTON
             _ONimageFILE = value
             If (_ONimageFILE <> "") Then
                 Try
-                    Dim temp As New Filestream(DATAPATH & "\" & _ONimageFILE, FileMode.Open, FileAccess.Read)
-                    _ONimage = Image.FromStream(temp)
-                    temp.Close()
+                    Using temp As New Filestream(DATAPATH & "\" & _ONimageFILE, FileMode.Open, FileAccess.Read)
+                        _ONimage = New Bitmap(Image.FromStream(temp))
+                    End Using
                 Catch ex As Exception
                     _ONimage = Nothing
                 End Try

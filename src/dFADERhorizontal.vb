@@ -104,6 +104,8 @@ Public Class dFADERhorizontal
         Else
             e.Graphics.DrawString(Me.Text, Me.Font, bBr1, (Me.SliderSize.Width + (Me.Width - 120)), pozit)
         End If
+        bBr1.Dispose()
+        sf.Dispose()
 
         ' The caption is drawn before the base slider paints.
         MyBase.OnPaint(e)
@@ -204,9 +206,9 @@ Public Class dFADERhorizontal
                 Try
                     ' Any failure leaves the image Nothing, so switching then uses the LED style
                     ' instead of an image.
-                    Dim fs As New System.IO.FileStream(DATAPATH & "\" & _OFFimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
-                    _OFFimage = Image.FromStream(fs)
-                    fs.Close()
+                    Using fs As New System.IO.FileStream(DATAPATH & "\" & _OFFimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
+                        _OFFimage = New Bitmap(Image.FromStream(fs))
+                    End Using
 
                     ' The bar indent is half the image width, capped at a quarter of the control
                     ' width. At a width of 200, an image 60 wide gives 30, and one 120 wide gives
@@ -234,9 +236,9 @@ Public Class dFADERhorizontal
             _ONimageFILE = value
             If _ONimageFILE <> "" Then
                 Try
-                    Dim fs As New System.IO.FileStream(DATAPATH & "\" & _ONimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
-                    _ONimage = Image.FromStream(fs)
-                    fs.Close()
+                    Using fs As New System.IO.FileStream(DATAPATH & "\" & _ONimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
+                        _ONimage = New Bitmap(Image.FromStream(fs))
+                    End Using
                     Dim MindENT As Integer = _ONimage.Width / 2
                     If MindENT > (Me.Width / 4) Then MindENT = Me.Width / 4
                     BarIndent = MindENT

@@ -102,9 +102,9 @@ Public Class dLABEL
             ' image.
             If _OFFimageFILE <> "" Then
                 Try
-                    Dim fs As New System.IO.FileStream(DATAPATH & "\" & _OFFimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
-                    _OFFimage = Image.FromStream(fs)
-                    fs.Close()
+                    Using fs As New System.IO.FileStream(DATAPATH & "\" & _OFFimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
+                        _OFFimage = New Bitmap(Image.FromStream(fs))
+                    End Using
                 Catch ex As Exception
                     _OFFimage = Nothing
                 End Try
@@ -124,9 +124,9 @@ Public Class dLABEL
             _ONimageFILE = value
             If _ONimageFILE <> "" Then
                 Try
-                    Dim fs As New System.IO.FileStream(DATAPATH & "\" & _ONimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
-                    _ONimage = Image.FromStream(fs)
-                    fs.Close()
+                    Using fs As New System.IO.FileStream(DATAPATH & "\" & _ONimageFILE, System.IO.FileMode.Open, IO.FileAccess.Read)
+                        _ONimage = New Bitmap(Image.FromStream(fs))
+                    End Using
                 Catch ex As Exception
                     _ONimage = Nothing
                 End Try

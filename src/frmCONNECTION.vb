@@ -45,7 +45,7 @@ Public Class frmCONNECTION
         '------------------------------------
         '------------------------------------
         TIMERruns = 4
-        CONNdisplayed = 0
+        CONNdisplayed = idx                     'the channels listed above
         Timer1.Enabled = True
 
     End Sub
@@ -240,8 +240,8 @@ Public Class frmCONNECTION
         If txtIPADRESS.Text = "" Then Exit Sub
         If txtPORT.Text = "" Then Exit Sub
 
-        ' CInt throws on port text that is not a number, and nothing here catches it.
-        IDX = COMM.addIPADDRESS(txtIPADRESS.Text, CInt(txtPORT.Text))
+        ' Port text without digits gives port 0, whose connect error SCAN_BUS lists under the node.
+        IDX = COMM.addIPADDRESS(txtIPADRESS.Text, toINTEGER(txtPORT.Text))
         ERR = COMM.CHANNEL(IDX).devOPEN
         DMXface.LCD_SEND_SHUTUP(20)
         DMXface.LCD_SEND_SHUTUP(20)

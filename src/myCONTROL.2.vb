@@ -737,6 +737,7 @@ Public Class myCONTROL
                 lbONLINE.BackColor = System.Drawing.Color.Transparent
                 lbONLINE.ForeColor = System.Drawing.Color.Lime
                 lbONLINE.Text = "Verbinden"
+                Exit Sub
             End If
 
             If IsNothing(CONNdata.COMMchannel) = False Then

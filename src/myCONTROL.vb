@@ -592,9 +592,9 @@ Public Class _DATASEND
 
         Dim i As Integer = 0, element As Integer, realnummer As Integer, gefunden As Boolean
         For Each element In PROGnr
-            ' Program numbers start at 1 and are shifted into the shared range from 224. Program 1
-            ' becomes 224 and program 5 becomes 228.
-            realnummer = element - 1 + 224
+            ' Program numbers start at 1 and are mapped into the shared range by PGnumberTOCALL.
+            ' Program 1 becomes 224, program 5 becomes 228 and program 32 becomes 199.
+            realnummer = PGnumberTOCALL(element)
             gefunden = False
             For i = 0 To SCENEcalls.Length - 1
                 If realnummer = SCENEcalls(i) Then
@@ -614,7 +614,7 @@ Public Class _DATASEND
 
     Public Sub addPROGRAM(ByRef PROGnr As Integer)
         ' Uses the same mapping as addPROGRAMS, so program 1 becomes 224.
-        Dim i As Integer = 0, realnummer As Integer = PROGnr - 1 + 224
+        Dim i As Integer = 0, realnummer As Integer = PGnumberTOCALL(PROGnr)
         For i = 0 To SCENEcalls.Length - 1
             If realnummer = SCENEcalls(i) Then
                 Exit Sub

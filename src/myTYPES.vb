@@ -209,6 +209,7 @@ Public Class _TIMER_DATA
         ' set to the full week. Only a partial selection gets bit 7. A complete date (day, month
         ' and year all flagged) clears this byte afterwards, so a date overrides weekdays.
         If REGISTERS(4) = 127 Or REGISTERS(4) = 255 Then
+            REGISTERS(4) = 0
             tmrDAYS = "MOTUWETHFRSASU"
         ElseIf REGISTERS(4) = 0 Then
             If tmrACTIVE = True Then

@@ -93,9 +93,9 @@ Module smartCONNECT
     ''' </summary>
     Public Sub endTIMER()
         COMM_THREAD_CTRL = _COMM_THREAD_CONTROL.BREAK
-        Dim TIMEROUT As Double = Now.TimeOfDay.TotalMilliseconds + 500
+        Dim TIMEROUT As Date = Now.AddMilliseconds(500)
         While COMM_THREAD_STATUS <> _COMM_THREAD_CONTROL.BREAK
-            If Now.TimeOfDay.TotalMilliseconds > TIMEROUT Then
+            If Now > TIMEROUT Then
                 Exit While
             End If
             Application.DoEvents()
@@ -104,7 +104,8 @@ Module smartCONNECT
 
     ''' <summary>
     ''' Keeps only the digits, plus a minus sign if it comes before any digit and ALLOWminus is set.
-    ''' For example "a-1b2" gives -12, and "3-4" gives 34. It returns 0 when nothing is kept.
+    ''' For example "a-1b2" gives -12, and "3-4" gives 34. It returns 0 when nothing or only the
+    ''' minus is kept, and when the number does not fit an Integer.
     ''' </summary>
     Public Function toINTEGER(ByVal INDATA As String, Optional ByVal ALLOWminus As Boolean = False) As Integer
         Dim TXT As String = ""
@@ -127,7 +128,7 @@ Module smartCONNECT
             Return 0
         End If
 
-        Return CInt(TXT)
+        Integer.TryParse(TXT, toINTEGER)
 
     End Function
 

@@ -35,8 +35,14 @@ Public Class ConnectionTests
                                  Assert.Equal(2, DIALOG.tvCONNECTIONS.Nodes.Count)
 
                                  DIALOG.txtIPADRESS.Text = "127.0.0.1"
+                                 DIALOG.txtPORT.Text = "abc"
                                  DIALOG.cmdCONNECT.PerformClick()
-                                 Dim MODULE_NODE As TreeNode = DIALOG.tvCONNECTIONS.Nodes(2)
+                                 Assert.Equal("IP Adress: 127.0.0.1 Port:abc", DIALOG.tvCONNECTIONS.Nodes(2).Text)
+                                 Assert.Equal("", DIALOG.tvCONNECTIONS.Nodes(2).Nodes.Cast(Of TreeNode).Single.Name)
+
+                                 DIALOG.txtPORT.Text = P.HOST.PORTS(1).ToString
+                                 DIALOG.cmdCONNECT.PerformClick()
+                                 Dim MODULE_NODE As TreeNode = DIALOG.tvCONNECTIONS.Nodes(3)
                                  Assert.Equal("IP Adress: 127.0.0.1 Port:" & P.HOST.PORTS(1), MODULE_NODE.Text)
                                  Assert.Equal("Bus Adress:3  Wohnzimmer", MODULE_NODE.Nodes(0).Text)
 

@@ -135,7 +135,7 @@ Public Class RowTests
     <Fact>
     Public Sub Triggers_CallFiresTheTrigger_AdjustTimeTogglesAndSavesTheTime()
         PanelSession.RUN(Sub()
-                             Using P As New PanelSession(PanelSession.SAVED.DIRECT)
+                             Using P As New PanelSession(PanelSession.SAVED.DIRECT, Sub(C) C.TRIGGERS(1) = C.TRIGGERS(1).Substring(0, 45))
                                  P.ROWcontrol(Of Button)(P.ROWof("Abendlicht"), P.FORM.dcmdON).PerformClick()
                                  Assert.True(PanelSession.WAIT(Function() P.HOST.DEVICE.TRIGGERcalls.Contains(0) AndAlso P.HOST.DEVICE.SCENEcalls.Contains(1)))
 
@@ -151,6 +151,7 @@ Public Class RowTests
                                  P.ROWcontrol(Of Button)(ALARM, P.FORM.dcmdOFF).PerformClick()
                                  Assert.Equal("07:05:00", TIME.Text)
                                  Assert.True(PanelSession.WAIT(Function() P.HOST.DEVICE.TRIGGERS(1).Substring(24, 4) = Chr(0) & Chr(&H80) & Chr(&H85) & Chr(&H87)))
+                                 Assert.Equal(New String(Chr(0), 17), P.HOST.DEVICE.TRIGGERS(1).Substring(32))
 
                                  P.FORM.NEWconnectionAVAILABLE()
                                  Assert.True(PanelSession.WAIT(Function() Not P.FORM.PANEL.Controls.Contains(TIME) AndAlso P.ROWS() = 16))

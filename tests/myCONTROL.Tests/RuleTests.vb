@@ -28,7 +28,12 @@ Public Class FrameReaderTests
     End Sub
 
     <Fact>
-    Public Sub Send_WrongEndByteClosesTheLink_ATimeoutKeepsItOpen()
+    Public Sub Send_SkipsANoiseByte_WrongEndByteClosesTheLink_ATimeoutKeepsItOpen()
+        Using PEER As New RawPeer("x" & Chr(2) & Chr(2) & "OK" & Chr(3))
+            Dim RESP As String = ""
+            Assert.Equal(COMM_ERRORS.OK, PEER.CHANNEL().SEND("V", RESP, 100, 0))
+            Assert.Equal("OK", RESP)
+        End Using
         Using PEER As New RawPeer(Chr(2) & Chr(2) & "AB" & Chr(4))
             Dim CH As COMM_CHANNEL = PEER.CHANNEL()
             Dim RESP As String = ""
@@ -40,6 +45,18 @@ Public Class FrameReaderTests
             Dim RESP As String = ""
             Assert.Equal(COMM_ERRORS.RECEIVE_TIMOUT_FRAME_ERROR, CH.SEND("V", RESP, 20, 0))
             Assert.Equal(G_STATUS.OPEN, CH.CONN_STATUS)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScanBus_ReadsEachReplyByItsLength_AlsoBeyondTheAddressRange_AndWithoutData()
+        Using PEER As New RawPeer(Chr(2) & Chr(8) & Chr(&HE0) & Chr(3) & "Eins" & Chr(&H95) & Chr(3) & Chr(3) &
+                                  Chr(2) & Chr(2) & Chr(&HE0) & Chr(5) & Chr(3))
+            Dim BUS As New _BUS_DEVICES_AVAILABLE
+            Assert.Equal(COMM_ERRORS.OK, PEER.CHANNEL().SCANBUS(0, BUS))
+            Assert.Equal({3, 5}, BUS.BUSADDRESS)
+            Assert.Equal({"Eins", ""}, BUS.DEVICENAME)
+            Assert.Equal({3, 0}, BUS.PRODUCT_CODE)
         End Using
     End Sub
 End Class
@@ -110,6 +127,9 @@ Public Class SendStackTests
 
     <Fact>
     Public Sub OutputsScenesProgramsAndTriggers_BuildTheirCommands()
+        DMXface = New clsDMXface
+        DMXface.INITIALIZE()
+        ReDim DMXface.PROGRAM(39)
         Dim STACK As New _DATASEND
         Dim OUT As String = ""
         STACK.addOUTPORT(3, 5)
@@ -121,8 +141,9 @@ Public Class SendStackTests
         STACK.addSZENE(4)
         STACK.addPROGRAM(1)
         STACK.addSZENE(4)
+        STACK.addPROGRAM(33)
         Assert.True(STACK.getSZENEsendDATA(OUT))
-        Assert.Equal("P" & Chr(4) & Chr(224), OUT)
+        Assert.Equal("P" & Chr(4) & Chr(224) & Chr(200), OUT)
 
         STACK.addTRIGGER(2)
         STACK.addTRIGGER(2)
@@ -156,6 +177,10 @@ Public Class TimerTests
         Assert.Equal("23:03:00", BACK.tmrTIME)
         Assert.Equal("MOSU", BACK.tmrDAYS)
         Assert.Equal("", BACK.tmrDATE)
+
+        T.tmrTIME = "99999999999:5"
+        T.REGISTERStoDATA()
+        Assert.Equal("00:05:00", T.tmrTIME)
     End Sub
 
     <Fact>
