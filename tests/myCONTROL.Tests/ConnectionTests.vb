@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 2 and 3: connecting from the scan and by IP address and port.
+''' Connecting from the scan and by IP address and port.
 ''' </summary>
 Public Class ConnectionTests
 

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Jobs 4 to 9: the rows of the window, driven through their own controls, checked in the
-''' stand-in's state or on the row after the next status poll.
+''' The rows of the window, driven through their own controls, checked in the stand-in's state or
+''' on the row after the next status poll.
 ''' </summary>
 Public Class RowTests
 

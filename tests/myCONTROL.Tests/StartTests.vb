@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 1: the start, with and without a saved connection.
+''' The start, with and without a saved connection.
 ''' </summary>
 Public Class StartTests
 

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 10 to 12: the clock, the status line and the window itself.
+''' The clock, the status line and the window itself.
 ''' </summary>
 Public Class WindowTests
 
