@@ -118,7 +118,7 @@ Public Class INTERFACES
         ' not yet include them when this function returns.
         If CONNECTION_TYPE = CONNECTION_TYPE.GET_LAN Or CONNECTION_TYPE = CONNECTION_TYPE.GET_USBandLAN Then
             'SEARCH NET DEVICES
-            Dim refBuffer() As Byte = SeachMsgBytes(UDPsearchNAME)
+            Dim refBuffer() As Byte = SearchMsgBytes(UDPsearchNAME)
             udpRep = New IPEndPoint(IPAddress.Parse(My.Settings.UDPsearchADDRESS), bPort)
             Try
                 ' Socket errors are swallowed. This function only ever returns OK, whatever the
@@ -343,7 +343,7 @@ Public Class INTERFACES
     End Function
 
 
-    Private Function SeachMsgBytes(ByVal pwd As String) As Byte()
+    Private Function SearchMsgBytes(ByVal pwd As String) As Byte()
         Dim tmpCTR As Short = 0
         Dim cmd As String = ""
         For tmpCTR = 0 To COMMANDS.Length - 1

@@ -313,9 +313,9 @@ Partial Public Class clsDMXface
         End If
         OUTDATA = ftime.ToString & " Sec."
     End Sub
-    Public Function CONVERT_FADE(ByVal SCENEnr As Integer, ByVal fromREVSISION As Single, ByVal toREVISION As Single) As COMM_ERRORS
+    Public Function CONVERT_FADE(ByVal SCENEnr As Integer, ByVal fromREVISION As Single, ByVal toREVISION As Single) As COMM_ERRORS
         ' Only the major version counts, so 3.99 and 4.60 compare as 3 and 4.
-        Dim fromV As Integer = Int(fromREVSISION)
+        Dim fromV As Integer = Int(fromREVISION)
         Dim toV As Integer = Int(toREVISION)
         '
         Select Case fromV
@@ -352,11 +352,11 @@ Partial Public Class clsDMXface
     End Sub
 #End Region
     ''' -----------------------------------------------------------------------------
-    Public Function CONVERT_TIMER(ByVal SCENEnr As Integer, ByVal fromREVSISION As Single, ByVal toREVISION As Single) As COMM_ERRORS
+    Public Function CONVERT_TIMER(ByVal SCENEnr As Integer, ByVal fromREVISION As Single, ByVal toREVISION As Single) As COMM_ERRORS
         '
         '  Timer Config anpassen
         '-------------------------
-        Select Case fromREVSISION
+        Select Case fromREVISION
             ' Up to 5.02, TIMERnumber is an index and TIMERaction is 0, 1 or 2; from 5.03 both are
             ' bit masks. Index 3 with action 1 becomes number 8 and action 8.
             Case 0 To 5.02F

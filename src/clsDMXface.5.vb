@@ -554,7 +554,7 @@ Partial Public Class clsDMXface
         Return RESULT
     End Function
 
-    Public Function IRseqCATUREenable() As COMM_ERRORS
+    Public Function IRseqCAPTUREenable() As COMM_ERRORS
         Dim resp As String = ""
         Dim RESULT As COMM_ERRORS = myCOMM.SEND("i" + Chr(1), resp, 100, myBUSADDRESS)
         Return RESULT

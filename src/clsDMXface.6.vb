@@ -286,7 +286,7 @@ Partial Public Class clsDMXface
         If ERR = COMM_ERRORS.OK Then NETWORK_SETUP.NW_COMMON_UPtoDATE = True
         Return ERR
     End Function
-    Public Function GET_NETORK_STATUS() As COMM_ERRORS
+    Public Function GET_NETWORK_STATUS() As COMM_ERRORS
         Dim TXstring As String = Chr(&H6B) & Chr(&H2)
         Dim RXstring As String = ""
         Dim ERR As COMM_ERRORS

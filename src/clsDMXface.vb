@@ -89,14 +89,14 @@ Partial Public Class clsDMXface
         Me.DMX_LIMIT_8BIT = 16
         Me.SETUP.SET_EMPTY()
         Me.NETWORK_SETUP.INITIALIZE()
-        Me.STATUS.INITALIZE()
+        Me.STATUS.INITIALIZE()
         Me.BASEVALUES.INITIALIZE(0)
         Me.SENDstack.INITIALIZE()
 
     End Sub
     '*********************************************************************
     '*********************************************************************
-    Function COPYsene(ByRef SOURCE As _SCENE_DATA, ByRef DEST As _SCENE_DATA)
+    Function COPYscene(ByRef SOURCE As _SCENE_DATA, ByRef DEST As _SCENE_DATA)
         Dim cnt As Integer
 
         ' DEST channel arrays are resized to SOURCE.NRofCHANNELS, so DEST never shares SOURCE's
@@ -143,7 +143,7 @@ Partial Public Class clsDMXface
         If SZENENNUMMER = 0 Then MsgBox("getCURRENTsceneDATA SZENE = 0")
         Dim HW As COMM_ERRORS = loadSCENE(SZENENNUMMER - 1)
         If HW <> COMM_ERRORS.OK Then Return HW
-        COPYsene(SCENE(SZENENNUMMER - 1), currentSCENE)
+        COPYscene(SCENE(SZENENNUMMER - 1), currentSCENE)
         Return COMM_ERRORS.OK
     End Function
     '*********************************************************************

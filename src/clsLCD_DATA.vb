@@ -13,13 +13,13 @@ Public Class clsLCD_DATA
     Public Sub New(ByVal NRofPAGES As Integer)
         ReDim LCD(NRofPAGES - 1)
         For I As Integer = 0 To LCD.Count - 1
-            LCD(I).Intialize()
+            LCD(I).INITIALIZE()
         Next I
     End Sub
 
     Public Sub INITIALIZE()
         For I As Integer = 0 To LCD.Count - 1
-            LCD(I).Intialize()
+            LCD(I).INITIALIZE()
         Next I
     End Sub
 
@@ -31,7 +31,7 @@ Public Class clsLCD_DATA
     ''' </summary>
     Public Function LCDfromString(ByVal DATA As String, ByVal toINDEX As Integer) As Global.myCONTROL.COMM_ERRORS
         Dim OBJIDX As Integer = 0
-        LCD(toINDEX).Intialize()
+        LCD(toINDEX).INITIALIZE()
         While DATA.Length >= LCD_RX_OBJ_LENGTH
             With LCD(toINDEX).OBJ(OBJIDX)
                 ' A 255 in byte 0 or byte 31 leaves the slot at its defaults, but the slot is
@@ -149,7 +149,7 @@ Public Class clsLCD_DATA
         ''' <summary>
         ''' Holds 17 slots, but only the first maxOBJECTS (12) are reset and written out.
         ''' </summary>
-        Public Sub Intialize()
+        Public Sub INITIALIZE()
             maxOBJECTS = 12
             ReDim OBJ(16)
             For I As Integer = 0 To maxOBJECTS - 1

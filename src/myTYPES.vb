@@ -687,7 +687,7 @@ Public Class _STATUS
     '**************************************************************
     Public DMX_MASTER As Integer
 
-    Public Sub INITALIZE()
+    Public Sub INITIALIZE()
         DMXreadMODE = False
         TIMERblock = False
         ERRinnerLOOP = False
@@ -700,7 +700,7 @@ Public Class _STATUS
         DMX_MASTER = 255
     End Sub
     Public Sub New()
-        INITALIZE()
+        INITIALIZE()
     End Sub
 
 End Class
