@@ -979,10 +979,10 @@ Public Class COMM_CHANNEL
                     ' buffer is left unchanged.
                     If NoBTr Then
                         Me.DBGpacketCOUNT += 1
-                        Dim jonBytes() As Byte = New Byte(NoBTr - 1) {}                 'Byte buffer in INSTREAM
+                        Dim RXbytes() As Byte = New Byte(NoBTr - 1) {}                 'Byte buffer in INSTREAM
 
-                        STREAM.Read(jonBytes, 0, NoBTr)
-                        Me.RECEIVEdata = Me.RECEIVEdata & System.Text.Encoding.GetEncoding(1252).GetString(jonBytes, 0, jonBytes.Length)
+                        STREAM.Read(RXbytes, 0, NoBTr)
+                        Me.RECEIVEdata = Me.RECEIVEdata & System.Text.Encoding.GetEncoding(1252).GetString(RXbytes, 0, RXbytes.Length)
                     End If
 
 
@@ -1185,10 +1185,10 @@ Public Class COMM_CHANNEL
         'send ecp Data immer wenn rx available->promise NOP-data als default.
         'sendEcPFRAME antwortet wenn frame empfangen (erste antwort, nicht zwingend eine ACK)
         'wenn kein timeout-> antwort verpkt bysende empfängeraddress empfang OK
-        Dim DBGR As COMM_ERRORS = Me.devSENDFRAME(Chr(txFRAME.TO_ADR) & Chr(txFRAME.FROM_ADR) & txFRAME.DATA, TIMEOUT)   'warten length + 255msek= spec max. frame length (ara -> frame total length))
-        If Not DBGR = COMM_ERRORS.OK Then
-            devRETURNCODE = DBGR
-            Return DBGR
+        Dim RESULT As COMM_ERRORS = Me.devSENDFRAME(Chr(txFRAME.TO_ADR) & Chr(txFRAME.FROM_ADR) & txFRAME.DATA, TIMEOUT)   'warten length + 255msek= spec max. frame length (ara -> frame total length))
+        If Not RESULT = COMM_ERRORS.OK Then
+            devRETURNCODE = RESULT
+            Return RESULT
         End If
 
 

@@ -153,8 +153,8 @@ Partial Public Class clsDMXface
         LCD_DATA.LCD(NUMBER).TEXT = Mid(newTEXT, 1, 32)
         ' Texts are stored four to a page. For example, NUMBER 13 sits on page (Text_LCD_PAGE >>
         ' 2) + 3 together with texts 12 to 15.
-        Dim HELP1 As Integer = BASEVALUES.Text_LCD_PAGE >> 2
-        Dim HELP As Integer = (NUMBER >> 2) + HELP1
+        Dim FIRSTpage As Integer = BASEVALUES.Text_LCD_PAGE >> 2
+        Dim PAGEnr As Integer = (NUMBER >> 2) + FIRSTpage
         Dim myPOS As Integer = NUMBER And 252
         ' copy all TEXTS OF THIS TEXTPAGE to string E - text
         Dim myTEXTS As String = ""
@@ -168,18 +168,18 @@ Partial Public Class clsDMXface
             End Try
         Next
         ' The page number is always sent as two bytes here.
-        Return myCOMM.SEND("E" & Chr(HELP >> 8) & Chr(HELP And 255) & myTEXTS, tmp, 200, myBUSADDRESS)
+        Return myCOMM.SEND("E" & Chr(PAGEnr >> 8) & Chr(PAGEnr And 255) & myTEXTS, tmp, 200, myBUSADDRESS)
     End Function
     Public Function loadTEXT_LCD_PAGES() As COMM_ERRORS
         If Version < 5.14F Then Return COMM_ERRORS.OK
         If IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
         Dim tmp As String = ""
-        Dim HELP1 As Integer = BASEVALUES.Text_LCD_PAGE >> 2
+        Dim FIRSTpage As Integer = BASEVALUES.Text_LCD_PAGE >> 2
         ' Only whole groups of four are read.
         Dim MAXPAGE As Integer = LCD_DATA.LCD.Count >> 2
         Dim rtn As COMM_ERRORS
         For i As Integer = 0 To MAXPAGE - 1
-            rtn = LOAD_TEXT_PAGE(i + HELP1, tmp)
+            rtn = LOAD_TEXT_PAGE(i + FIRSTpage, tmp)
             If rtn = COMM_ERRORS.OK Then
                 ' A shorter reply leaves the labels unchanged.
                 If tmp.Length >= 128 Then
@@ -250,8 +250,8 @@ Partial Public Class clsDMXface
         ' This uses the same grouping as the LCD texts, but the page number is a single byte. For
         ' example, NUMBER 6 writes texts 4 to 7 on page (Text_Program >> 2) + 1.
         PROGRAM(NUMBER).TEXT = Mid(newTEXT, 1, 32)
-        Dim HELP1 As Integer = BASEVALUES.Text_Program >> 2
-        Dim HELP As Integer = (NUMBER >> 2) + HELP1
+        Dim FIRSTpage As Integer = BASEVALUES.Text_Program >> 2
+        Dim PAGEnr As Integer = (NUMBER >> 2) + FIRSTpage
         Dim myPOS As Integer = NUMBER And 252
         ' copy all TEXTS OF THIS TEXTPAGE to string E - text
         Dim myTEXTS As String = ""
@@ -262,14 +262,14 @@ Partial Public Class clsDMXface
                 myTEXTS = myTEXTS & FILLUPCHAR("", vbNullChar, 32)
             End Try
         Next
-        Return myCOMM.SEND("E" & Chr(HELP) & myTEXTS, tmp, 100, myBUSADDRESS)
+        Return myCOMM.SEND("E" & Chr(PAGEnr) & myTEXTS, tmp, 100, myBUSADDRESS)
     End Function
     Public Function saveTEXTprograms() As COMM_ERRORS
         If IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
         Dim i As Integer = 0
         Dim myTEXTS As String = ""
-        Dim HELP1 As Integer = BASEVALUES.Text_Program >> 2
-        Dim HELP As Integer = 0
+        Dim FIRSTpage As Integer = BASEVALUES.Text_Program >> 2
+        Dim PAGEnr As Integer = 0
         Dim s As String = ""
         For i = 0 To PROGRAM.Length - 1 Step 4
             myTEXTS = FILLUPCHAR(PROGRAM(i).TEXT, vbNullChar, 32)
@@ -282,8 +282,8 @@ Partial Public Class clsDMXface
             Catch
                 myTEXTS = myTEXTS & FILLUPCHAR("", vbNullChar, 32)
             End Try
-            HELP = HELP1 + (i >> 2)
-            saveTEXTprograms = myCOMM.SEND("E" & Chr(HELP) & myTEXTS, s, 100, myBUSADDRESS)
+            PAGEnr = FIRSTpage + (i >> 2)
+            saveTEXTprograms = myCOMM.SEND("E" & Chr(PAGEnr) & myTEXTS, s, 100, myBUSADDRESS)
             ' Stops at the first failed page and returns its error.
             If saveTEXTprograms <> COMM_ERRORS.OK Then Exit Function
         Next
@@ -376,10 +376,10 @@ Partial Public Class clsDMXface
     Public Function loadTEXTprograms() As COMM_ERRORS
         If IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
         Dim tmp As String = ""
-        Dim HELP1 As Integer = BASEVALUES.Text_Program >> 2
+        Dim FIRSTpage As Integer = BASEVALUES.Text_Program >> 2
         Dim MAXPROGRAM As Integer = PROGRAM.Length >> 2
         For i As Integer = 0 To MAXPROGRAM - 1
-            loadTEXTprograms = myCOMM.SEND("F" & Chr(i + HELP1), tmp, 100, myBUSADDRESS)
+            loadTEXTprograms = myCOMM.SEND("F" & Chr(i + FIRSTpage), tmp, 100, myBUSADDRESS)
             ' Stops at the first failed page and returns that error. A shorter reply leaves the
             ' labels unchanged.
             If loadTEXTprograms = COMM_ERRORS.OK Then

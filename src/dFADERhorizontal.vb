@@ -98,8 +98,8 @@ Public Class dFADERhorizontal
         ' The midpoint is 127.5 for 0 to 255. From there upward the knob is on the right, so the
         ' caption goes left. Below it the caption moves right by Width - 120, which is 80 at a
         ' width of 200.
-        Dim indMAX As Double = (Me.Maximum + Me.Minimum) / 2
-        If Me.Value >= indMAX Then
+        Dim indMIDDLE As Double = (Me.Maximum + Me.Minimum) / 2
+        If Me.Value >= indMIDDLE Then
             e.Graphics.DrawString(Me.Text, Me.Font, bBr1, Me.SliderSize.Width, pozit)
         Else
             e.Graphics.DrawString(Me.Text, Me.Font, bBr1, (Me.SliderSize.Width + (Me.Width - 120)), pozit)

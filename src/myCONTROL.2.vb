@@ -41,7 +41,7 @@ Public Class myCONTROL
     Private MOUSEupPOINT As Drawing.Point
     Private MOUSEdragPOINT As Drawing.Point
 
-    Private Sub SMART_CONNECT_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub myCONTROL_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' The window is shrunk to the working area of the first entry in Screen.AllScreens when
         ' the designed height is larger.
         If Me.Height > Screen.AllScreens(0).WorkingArea.Height Then '<=== grössere Auflösung als Fenster-Grösse
@@ -409,7 +409,7 @@ Public Class myCONTROL
             Dim I As Integer
 
             For I = 0 To lbZUSATZ.Count - 1
-                Dim index2 As Integer = DMXfaceCONTENT.ELEMENT(I).ELEM_NR
+                Dim ELEMnr As Integer = DMXfaceCONTENT.ELEMENT(I).ELEM_NR
 
                 Select Case DMXfaceCONTENT.ELEMENT(I).ELEM_TYPE
                     Case _ELEMENT_TYPES.DMX_CHANNEL
@@ -424,26 +424,26 @@ Public Class myCONTROL
                                     cmdUP(I).Visible = False
                                     cmdDOWN(I).Visible = False
                                 End If
-                                If ctrlFADER(I).Value <> DMXface.DMX_Channels(index2 - 1).VALUE Then
+                                If ctrlFADER(I).Value <> DMXface.DMX_Channels(ELEMnr - 1).VALUE Then
                                     ' The flag must be set before Value is assigned, because the
                                     ' assignment raises ValueChanged, and the handler uses the
                                     ' flag to skip sending the controller's own value back to it.
                                     ctrlFADER(I).wasSENTtoVALUE = True
-                                    ctrlFADER(I).Value = DMXface.DMX_Channels(index2 - 1).VALUE
+                                    ctrlFADER(I).Value = DMXface.DMX_Channels(ELEMnr - 1).VALUE
                                 End If
 
-                                If IsNothing(DMXface.DMX_Channels(index2 - 1).PLUGIN) = False Then
+                                If IsNothing(DMXface.DMX_Channels(ELEMnr - 1).PLUGIN) = False Then
                                     ' With a plugin, the fader range runs from table entry 0 to
                                     ' table entry 4 and the text comes from the plugin; without
                                     ' one the range is 0 to 255.
-                                    ctrlFADER(I).Minimum = DMXface.DMX_Channels(index2 - 1).PLUGIN.TABELLE(0).WERT
-                                    ctrlFADER(I).Maximum = DMXface.DMX_Channels(index2 - 1).PLUGIN.TABELLE(4).WERT
-                                    Dim VALUEtext As String = DMXface.DMX_Channels(index2 - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(index2 - 1).VALUE)
+                                    ctrlFADER(I).Minimum = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(0).WERT
+                                    ctrlFADER(I).Maximum = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(4).WERT
+                                    Dim VALUEtext As String = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(ELEMnr - 1).VALUE)
                                     ctrlFADER(I).Text = VALUEtext
                                 Else
                                     ctrlFADER(I).Minimum = 0
                                     ctrlFADER(I).Maximum = 255
-                                    ctrlFADER(I).Text = "Wert:" & DMXface.DMX_Channels(index2 - 1).VALUE
+                                    ctrlFADER(I).Text = "Wert:" & DMXface.DMX_Channels(ELEMnr - 1).VALUE
                                 End If
 
                             Case _ELEMENT_DISPLAY.DISPLAY_OFF_ON
@@ -457,8 +457,8 @@ Public Class myCONTROL
                                 Dim limitOFF As Integer = 0
                                 ' A channel counts as on only when its value is above this lower
                                 ' limit, so a value equal to the limit shows as off.
-                                If IsNothing(DMXface.DMX_Channels(index2 - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(index2 - 1).PLUGIN.TABELLE(0).WERT
-                                If DMXface.DMX_Channels(index2 - 1).VALUE > limitOFF Then
+                                If IsNothing(DMXface.DMX_Channels(ELEMnr - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(0).WERT
+                                If DMXface.DMX_Channels(ELEMnr - 1).VALUE > limitOFF Then
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                     cmdON(I).Text = "Eingeschaltet"
                                 Else
@@ -472,8 +472,8 @@ Public Class myCONTROL
                                 cmdUP(I).Visible = False
                                 cmdDOWN(I).Visible = False
                                 Dim limitOFF As Integer = 0
-                                If IsNothing(DMXface.DMX_Channels(index2 - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(index2 - 1).PLUGIN.TABELLE(0).WERT
-                                If DMXface.DMX_Channels(index2 - 1).VALUE > limitOFF Then
+                                If IsNothing(DMXface.DMX_Channels(ELEMnr - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(0).WERT
+                                If DMXface.DMX_Channels(ELEMnr - 1).VALUE > limitOFF Then
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                     cmdON(I).Text = "Abschalten"
                                 Else
@@ -486,10 +486,10 @@ Public Class myCONTROL
                                 cmdON(I).Visible = False
                                 cmdUP(I).Visible = False
                                 cmdDOWN(I).Visible = False
-                                If IsNothing(DMXface.DMX_Channels(index2 - 1).PLUGIN) = True Then
-                                    lbWERT(I).Text = "Wert: " & DMXface.DMX_Channels(index2 - 1).VALUE
+                                If IsNothing(DMXface.DMX_Channels(ELEMnr - 1).PLUGIN) = True Then
+                                    lbWERT(I).Text = "Wert: " & DMXface.DMX_Channels(ELEMnr - 1).VALUE
                                 Else
-                                    lbWERT(I).Text = "Wert: " & DMXface.DMX_Channels(index2 - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(index2 - 1).VALUE)
+                                    lbWERT(I).Text = "Wert: " & DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(ELEMnr - 1).VALUE)
                                 End If
 
                             Case _ELEMENT_DISPLAY.OFF_ON_PLUS_MINUS
@@ -500,9 +500,9 @@ Public Class myCONTROL
                                 cmdUP(I).Visible = True
                                 cmdDOWN(I).Visible = True
                                 Dim limitOFF As Integer = 0
-                                If IsNothing(DMXface.DMX_Channels(index2 - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(index2 - 1).PLUGIN.TABELLE(0).WERT
+                                If IsNothing(DMXface.DMX_Channels(ELEMnr - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(0).WERT
                                 cmdON(I).Text = "Einschalten"
-                                If DMXface.DMX_Channels(index2 - 1).VALUE > limitOFF Then
+                                If DMXface.DMX_Channels(ELEMnr - 1).VALUE > limitOFF Then
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                 Else
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_off_blau
@@ -511,10 +511,10 @@ Public Class myCONTROL
                     Case _ELEMENT_TYPES.INPORT
                         ' Input numbers from 25 up are read from BUSINPORT, shifted so that 25
                         ' maps to BUSINPORT(0); lower numbers use INPORT(ELEM_NR - 1).
-                        If index2 >= 25 Then
+                        If ELEMnr >= 25 Then
                             If DMXfaceCONTENT.ELEMENT(I).ELEM_DISP = _ELEMENT_DISPLAY.DISPLAY_OFF_ON Then
                                 lbWERT(I).Visible = False
-                                If DMXface.BUSINPORT(index2 - 25).DIGITAL > 0 Then
+                                If DMXface.BUSINPORT(ELEMnr - 25).DIGITAL > 0 Then
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                     cmdON(I).Text = "Eingeschaltet"
                                 Else
@@ -527,17 +527,17 @@ Public Class myCONTROL
                                 ' reading sits where the button would be.
                                 lbWERT(I).Location = New Point(cmdON(I).Location.X, lbWERT(I).Location.Y)
 
-                                If IsNothing(DMXface.BUSINPORT(index2 - 25).PLUGIN) = True Then
-                                    lbWERT(I).Text = DMXface.BUSINPORT(index2 - 25).ANALOG
+                                If IsNothing(DMXface.BUSINPORT(ELEMnr - 25).PLUGIN) = True Then
+                                    lbWERT(I).Text = DMXface.BUSINPORT(ELEMnr - 25).ANALOG
                                 Else
-                                    lbWERT(I).Text = DMXface.BUSINPORT(index2 - 25).PLUGIN.getTEXTfromVALUE(DMXface.BUSINPORT(index2 - 25).ANALOG)
+                                    lbWERT(I).Text = DMXface.BUSINPORT(ELEMnr - 25).PLUGIN.getTEXTfromVALUE(DMXface.BUSINPORT(ELEMnr - 25).ANALOG)
                                 End If
                             End If
 
                         Else
                             If DMXfaceCONTENT.ELEMENT(I).ELEM_DISP = _ELEMENT_DISPLAY.DISPLAY_OFF_ON Then
                                 lbWERT(I).Visible = False
-                                If DMXface.INPORT(index2 - 1).DIGITAL > 0 Then
+                                If DMXface.INPORT(ELEMnr - 1).DIGITAL > 0 Then
                                     cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                     cmdON(I).Text = "Eingeschaltet"
                                 Else
@@ -546,16 +546,16 @@ Public Class myCONTROL
                                 End If
                             Else
                                 cmdON(I).Visible = False
-                                If IsNothing(DMXface.INPORT(index2 - 1).PLUGIN) = True Then
-                                    lbWERT(I).Text = DMXface.INPORT(index2 - 1).ANALOG.ToString
+                                If IsNothing(DMXface.INPORT(ELEMnr - 1).PLUGIN) = True Then
+                                    lbWERT(I).Text = DMXface.INPORT(ELEMnr - 1).ANALOG.ToString
                                 Else
-                                    lbWERT(I).Text = DMXface.INPORT(index2 - 1).PLUGIN.getTEXTfromVALUE(DMXface.INPORT(index2 - 1).ANALOG)
+                                    lbWERT(I).Text = DMXface.INPORT(ELEMnr - 1).PLUGIN.getTEXTfromVALUE(DMXface.INPORT(ELEMnr - 1).ANALOG)
                                 End If
                             End If
                         End If
 
                     Case _ELEMENT_TYPES.OUTPORT
-                        If DMXface.OUTPORT(index2 - 1).DIGITAL > 0 Then
+                        If DMXface.OUTPORT(ELEMnr - 1).DIGITAL > 0 Then
                             cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                             If DMXfaceCONTENT.ELEMENT(I).ELEM_DISP = _ELEMENT_DISPLAY.DISPLAY_OFF_ON Then
                                 cmdON(I).Text = "Eingeschaltet"
@@ -573,7 +573,7 @@ Public Class myCONTROL
 
                     Case _ELEMENT_TYPES.TRIGGER
                         If DMXfaceCONTENT.ELEMENT(I).ELEM_DISP = _ELEMENT_DISPLAY.ADJUST_TIME Then
-                            If DMXface.TRIGGER(index2 - 1).TIMER.tmrACTIVE = True Then
+                            If DMXface.TRIGGER(ELEMnr - 1).TIMER.tmrACTIVE = True Then
                                 cmdON(I).BackgroundImage = My.Resources.Button_Blau_on_grün
                                 cmdON(I).Text = "Aktiv"
                             Else
@@ -645,7 +645,7 @@ Public Class myCONTROL
         DMXface.SENDstack.addDMXOUTchannel(INDEX, sender.value)
     End Sub
 
-    Private Sub SMART_CONNECT_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub myCONTROL_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' The communication thread is told to stop before the channels are closed.
         COMM_THREAD_CTRL = _COMM_THREAD_CONTROL.STOP_EXIT
         COMM.CLOSE_ALL()
@@ -992,15 +992,15 @@ Public Class myCONTROL
         ' Before the form is first shown its size is not final, so scaling is skipped.
         If isSHOWN = False Then Exit Sub
         If Me.WindowState = FormWindowState.Minimized Then Exit Sub
-        Dim BREITERalsHOCH As Boolean = False
+        Dim HOEHERalsBREIT As Boolean = False
         ' The flag is set when the working area is taller than wide, and only then is the width
         ' fitted to the screen as well.
-        If Screen.AllScreens(0).WorkingArea.Height > Screen.AllScreens(0).WorkingArea.Width Then BREITERalsHOCH = True
+        If Screen.AllScreens(0).WorkingArea.Height > Screen.AllScreens(0).WorkingArea.Width Then HOEHERalsBREIT = True
         Dim FaktorY As Double = 1
         Dim oldHoehe As Integer = 0
         Dim FaktorX As Double = 1
         Me.Location = New Drawing.Point(0, 0)
-        If BREITERalsHOCH = False Then
+        If HOEHERalsBREIT = False Then
             oldHoehe = Me.Height
             Me.Height = Screen.AllScreens(0).WorkingArea.Height
             ' The factor is new height over old height, e.g. 658 to 1040 gives about 1.58, and the

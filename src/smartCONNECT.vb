@@ -185,7 +185,7 @@ Module smartCONNECT
     Public Sub DMXfaceSEND()
         Dim DT As Integer = 0
         Dim DMXsendDATA As String = ""
-        Dim RETsize As String = ""
+        Dim RETdata As String = ""
         Dim COMMSTATUS As COMM_ERRORS = COMM_ERRORS.OK
 
         COMM_THREAD_CTRL = _COMM_THREAD_CONTROL.ONLINE
@@ -208,7 +208,7 @@ Module smartCONNECT
                 'Wenn ein DMXface definiert wurde
                 If IsNothing(DMXface) = False Then
                     If DMXface.DMXface_PROPERTYS_LOADED = False Then DMXface.COMMstatus = DMXface.GETPROPERTIES()
-                    Dim BOOL As Boolean = False
+                    Dim LOADED As Boolean = False
 
                     ' RELOADcontent is cleared only when both the elements and the unit names load
                     ' OK. On failure the whole block, including the tables, plugins and triggers,
@@ -216,7 +216,7 @@ Module smartCONNECT
                     If DMXfaceCONTENT.RELOADcontent Then
                         If DMXface.getELEMENTSfromMEMORY(DMXfaceCONTENT) = COMM_ERRORS.OK Then
                             If DMXface.getUNITelementnames(DMXfaceCONTENT) = COMM_ERRORS.OK Then
-                                BOOL = True
+                                LOADED = True
                                 DMXfaceCONTENT.RELOADcontent = False
                             End If
                         End If
@@ -240,22 +240,22 @@ Module smartCONNECT
                             End Select
                         Next
 
-                        DMXfaceCONTENT.CONTENTloaded = BOOL
+                        DMXfaceCONTENT.CONTENTloaded = LOADED
                     End If
 
                     ' The queues are sent in a fixed order: DMX, outputs, scenes, triggers. Each
                     ' SEND overwrites COMMstatus, so only the status of the last send is kept.
                     If DMXface.SENDstack.getDMXsendDATA(DMXsendDATA) Then
-                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETsize, 300, CONNdata.BUSaddress)
+                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETdata, 300, CONNdata.BUSaddress)
                     End If
                     If DMXface.SENDstack.getOUTPORTsendDATA(DMXsendDATA) Then
-                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETsize, 300, CONNdata.BUSaddress)
+                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETdata, 300, CONNdata.BUSaddress)
                     End If
                     If DMXface.SENDstack.getSZENEsendDATA(DMXsendDATA) Then
-                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETsize, 300, CONNdata.BUSaddress)
+                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETdata, 300, CONNdata.BUSaddress)
                     End If
                     If DMXface.SENDstack.getTRIGGERsendDATA(DMXsendDATA) Then
-                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETsize, 300, CONNdata.BUSaddress)
+                        DMXface.COMMstatus = CONNdata.COMMchannel.SEND(DMXsendDATA, RETdata, 300, CONNdata.BUSaddress)
                     End If
 
                 End If
