@@ -241,9 +241,8 @@ Public Class INTERFACES
         If countALL = 0 Then Return (-1)
 
         Dim tmpCTR As Integer = 0
-        tmpCTR = 0
 
-        For tmpCTR = 0 To CInt(countALL - 1)
+        For tmpCTR = 0 To countALL - 1
             ' A local USB device is matched by serial number alone. Other devices must match type,
             ' address, port and serial.
             If refCONNDATA.localUSBdevice Then

@@ -543,8 +543,6 @@ Partial Public Class clsDMXface
             '
             '  new DMX Channel DES
             '------------------------
-            Dim adress As Integer = 0
-            '
             If DMXvalue >= 0 And DMXvalue <= 255 Then
                 SENDstr &= Chr(DMXchannelnumber - 1) & Chr(DMXvalue)
                 Return myCOMM.SEND(SENDstr, RCVstr, 200, myBUSADDRESS)

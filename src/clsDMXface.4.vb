@@ -6,11 +6,9 @@ Partial Public Class clsDMXface
 
     Public Function clearALLtexts() As COMM_ERRORS
         Dim error_count As Integer
-        Dim tmp As String, i As Integer
+        Dim i As Integer
         Dim x As COMM_ERRORS
         If IsNothing(myCOMM) Then Return COMM_ERRORS.Invalid_Index
-        tmp = ""
-        i = 0
         Dim empty As String = New String(vbNullChar, 128)
         Dim tb As Double = Now.TimeOfDay.TotalMilliseconds
         ' clear each text-page

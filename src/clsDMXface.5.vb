@@ -423,10 +423,7 @@ Partial Public Class clsDMXface
         ' are ignored, and OUTPORT is not updated here.
         Dim AND1 As Int64 = &HFF And BITMASK
         Dim AND2 As Int64 = (&HFF00 And BITMASK) >> 8
-        Dim RESULT As COMM_ERRORS = myCOMM.SEND("u" + Chr(ONOFF) + Chr(AND1) + Chr(AND2), myresp, 100, myBUSADDRESS)
-
-
-        Return RESULT
+        Return myCOMM.SEND("u" + Chr(ONOFF) + Chr(AND1) + Chr(AND2), myresp, 100, myBUSADDRESS)
 
 
     End Function
@@ -556,8 +553,7 @@ Partial Public Class clsDMXface
 
     Public Function IRseqCAPTUREenable() As COMM_ERRORS
         Dim resp As String = ""
-        Dim RESULT As COMM_ERRORS = myCOMM.SEND("i" + Chr(1), resp, 100, myBUSADDRESS)
-        Return RESULT
+        Return myCOMM.SEND("i" + Chr(1), resp, 100, myBUSADDRESS)
     End Function
 
     Public Function MIDIgetLASTevent(ByRef MIDIDATA As String) As COMM_ERRORS
@@ -568,8 +564,7 @@ Partial Public Class clsDMXface
 
     Public Function SEQUENCEplay(SEQUENZnr As Integer) As COMM_ERRORS
         Dim resp As String = ""
-        Dim RESULT As COMM_ERRORS = myCOMM.SEND("j" + Chr(2) + Chr(SEQUENZnr), resp, 100, myBUSADDRESS)
-        Return RESULT
+        Return myCOMM.SEND("j" + Chr(2) + Chr(SEQUENZnr), resp, 100, myBUSADDRESS)
     End Function
 
 

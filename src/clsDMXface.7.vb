@@ -53,7 +53,7 @@ Partial Public Class clsDMXface
     ''' </summary>
     Private Function WORDtoSTRING(ByVal WORDDATA As Integer) As String
 
-        Return Chr((WORDDATA And CInt(&HFF00)) >> 8) & Chr(WORDDATA And &HFF)
+        Return Chr((WORDDATA And &HFF00) >> 8) & Chr(WORDDATA And &HFF)
 
 
     End Function
@@ -73,7 +73,6 @@ Partial Public Class clsDMXface
                 TMtoSTRING = "0" & TMtoSTRING
             End While
         End If
-        TMtoSTRING = TMtoSTRING
     End Function
 
     ''' <summary>
@@ -81,18 +80,12 @@ Partial Public Class clsDMXface
     ''' 300 gives "12C".
     ''' </summary>
     Private Function TMtoSTRING(ByVal Indata As Integer, Optional ByVal LENGTH As Integer = 0) As String
-        Dim BYTEval As Integer
-
-
-        BYTEval = CInt(Indata)
-
-        TMtoSTRING = Hex(BYTEval)
+        TMtoSTRING = Hex(Indata)
         If LENGTH > 0 Then
             While Len(TMtoSTRING) < LENGTH
                 TMtoSTRING = "0" & TMtoSTRING
             End While
         End If
-        TMtoSTRING = TMtoSTRING
     End Function
 
     ''' <summary>
@@ -108,7 +101,6 @@ Partial Public Class clsDMXface
         If var_temp < MIN Then var_temp = MIN
 
         STRINGtoTM = CInt(Val("&H" & var_temp.ToString))
-        STRINGtoTM = STRINGtoTM
     End Function
 
     ''' <summary>
@@ -161,8 +153,6 @@ Partial Public Class clsDMXface
         If Asc(DATASTRING.Chars(LENGTH - 2)) > &H7F Then
             DATASTRING = Mid(DATASTRING, 1, LENGTH - 2)
         End If
-
-        Exit Sub
     End Sub
 
     Public Function CHECK_IP_STRING(ByRef INDATA As String, ByRef OUTDATA() As Byte) As Boolean
@@ -287,7 +277,7 @@ Partial Public Class clsDMXface
     Public Function DATA_CONVERT_FILESTRINGfromTABLE(ByRef TABLENR As Integer) As String
         ' Line format: "TBL", four hex digits for the table, ":", then the table as hex. Table 2
         ' starts "TBL0002:".
-        Dim OUTstring As String = "TBL" & BYTEtoHEX16(CInt(TABLENR)) & ":"
+        Dim OUTstring As String = "TBL" & BYTEtoHEX16(TABLENR) & ":"
         Dim DATAstring As String = ""
         Dim TEMPstring As String = DATA_CONVERT_PLUGIN(TABLENR).TABLEtoSTRING
         STRINGtoHEX(TEMPstring, DATAstring, False)
@@ -462,7 +452,7 @@ Partial Public Class clsDMXface
 
     Public Function TIMELINEtoFILESTRING(ByRef INDEX As Integer) As String
         ' Same "TML" + four hex digits + ":" + hex data layout as the table lines.
-        Dim OUTstring As String = "TML" & BYTEtoHEX16(CInt(INDEX)) & ":"
+        Dim OUTstring As String = "TML" & BYTEtoHEX16(INDEX) & ":"
         Dim DATAstring As String = ""
         Dim TEMPstring As String = TIMELINE(INDEX).DATAtoSTRING
         STRINGtoHEX(TEMPstring, DATAstring, False)
@@ -498,11 +488,8 @@ Partial Public Class clsDMXface
 
         ' Pages are 0 to LCD_MAX_PAGES-1.
         If INDEX >= LCD_MAX_PAGES Or INDEX < 0 Then Return COMM_ERRORS.INVALID_ARGS
-        Dim tIDX As Integer
-
         Dim COMMAND As String
-        tIDX = INDEX
-        COMMAND = Chr(&H1A) & Chr(0) & Chr(tIDX)
+        COMMAND = Chr(&H1A) & Chr(0) & Chr(INDEX)
         RESULT = myCOMM.SEND(COMMAND, LCD_DATA_String, 500, myBUSADDRESS)
         If RESULT <> COMM_ERRORS.OK Then Return RESULT
 
@@ -528,8 +515,7 @@ Partial Public Class clsDMXface
         If myCOMM.DEVICEtype = DEVICE_TYPES.USB Then
             If tIDX <= 7 Then
                 COMMAND = Chr(&H1A) & Chr(&H2) & Chr(tIDX)
-                Dim ABC As COMM_ERRORS
-                ABC = myCOMM.SEND(COMMAND, LCD_DATA_String, 0, myBUSADDRESS)
+                myCOMM.SEND(COMMAND, LCD_DATA_String, 0, myBUSADDRESS)
             End If
 
         End If
@@ -539,8 +525,7 @@ Partial Public Class clsDMXface
                 'we need to update the lcd in the device'
                 If tIDX <= 7 Then
                     COMMAND = Chr(&H1A) & Chr(&H2) & Chr(tIDX)
-                    Dim ABC As COMM_ERRORS
-                    ABC = myCOMM.SEND(COMMAND, LCD_DATA_String, 0, myBUSADDRESS)
+                    myCOMM.SEND(COMMAND, LCD_DATA_String, 0, myBUSADDRESS)
                 End If
             End If
 
@@ -552,9 +537,9 @@ Partial Public Class clsDMXface
 
     Public Function LCDtoFILESTRING(ByRef INDEX As Integer) As String
         ' Same "LCD" + four hex digits + ":" + hex data layout. Page 3 starts "LCD0003:".
-        Dim OUTstring As String = "LCD" & BYTEtoHEX16(CInt(INDEX)) & ":"
+        Dim OUTstring As String = "LCD" & BYTEtoHEX16(INDEX) & ":"
         Dim DATAstring As String = ""
-        Dim TEMPstring As String = LCD_DATA.STRINGfromLCD(CInt(INDEX))
+        Dim TEMPstring As String = LCD_DATA.STRINGfromLCD(INDEX)
         STRINGtoHEX(TEMPstring, DATAstring, False)
 
         OUTstring = OUTstring & DATAstring

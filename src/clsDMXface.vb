@@ -137,7 +137,6 @@ Partial Public Class clsDMXface
     '*********************************************************************
     Public Function getCURRENTsceneDATA(Optional SZENENNUMMER As Integer = -1) As COMM_ERRORS
         If IsNothing(Me.myCOMM) = True Then Return COMM_ERRORS.Invalid_Index
-        Dim RETdata As String = ""
         ' The scene number is 1-based. With the default of -1, loadSCENE gets -2 and returns
         ' INVALID_ARGS; with 0 it gets -1 after the message box.
         If SZENENNUMMER = 0 Then MsgBox("getCURRENTsceneDATA SZENE = 0")
@@ -162,7 +161,6 @@ Partial Public Class clsDMXface
             ' At least two bytes per channel must be present before any parsing.
             If INhalt.Length < Me.DMX_LIMIT_SCENE * 2 Then Return COMM_ERRORS.Non_Expected_Data_Received
             Dim cnt As Integer = 0
-            Dim cntt As Integer = 0
             For cnt = 0 To smartCONNECT.DMXface.DMX_LIMIT_SCENE - 1
                 ' Unlike loadSCENE, this merges: only channels flagged in the reply overwrite
                 ' currentSCENE, and unflagged channels keep their values.
@@ -223,7 +221,6 @@ Partial Public Class clsDMXface
         With Me.SCENE(Number)
             If RetString.Length < Me.DMX_LIMIT_SCENE * 2 Then Return -1
             Dim cnt As Integer = 0
-            Dim cntt As Integer = 0
             ' Each channel takes two bytes, value then flag; a nonzero flag marks the channel as
             ' used. With 16 channels, 32 chars are consumed before the control block.
             For cnt = 0 To DMX_LIMIT_SCENE - 1
@@ -372,7 +369,7 @@ Partial Public Class clsDMXface
     '*********************************************************************
     '*********************************************************************
     Private Function SCENE_READ_FLAGS_AND_DATA(ByVal SceneNR As Integer, ByVal SCENEDATA As String) As COMM_ERRORS
-        Dim Mask, IDXflags, CharFLAGS, IDXdata As Integer
+        Dim Mask, IDXflags, IDXdata As Integer
         ' The minimum length is 65 (header plus 48 flag bytes) plus one value byte per extended
         ' channel. For example, with DMX_LIMIT_TOTAL = 512 that is 65 + 288 = 353 chars.
         If SCENEDATA.Length < 65 + Me.DMX_LIMIT_TOTAL - 224 Then Return COMM_ERRORS.Invalid_Parameter
@@ -471,7 +468,7 @@ Partial Public Class clsDMXface
         ' 29 keep their old text.
         Dim ENDtextpage As Integer = Me.SCENE.Length >> 2
         For cnt As Integer = 0 To ENDtextpage - 1
-            hw = CType(Me.myCOMM.SEND("F" & Chr(cnt + StartTEXTpage), RETstring, 150, Me.myBUSADDRESS), Integer)
+            hw = Me.myCOMM.SEND("F" & Chr(cnt + StartTEXTpage), RETstring, 150, Me.myBUSADDRESS)
             If hw = COMM_ERRORS.OK Then
                 ' A short page reply is skipped without error. Zero padding is stripped from each
                 ' name.

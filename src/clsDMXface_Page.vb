@@ -204,7 +204,7 @@ Partial Public Class clsDMXface
       DATA_ARRAY.BUSADDRESS = myBUSADDRESS
 
       'Read List
-      err = (myCOMM.SEND("OL", ReceivedData, 200, myBUSADDRESS))
+      err = myCOMM.SEND("OL", ReceivedData, 200, myBUSADDRESS)
       If err = COMM_ERRORS.OK Then
          REMOVE_CMD_REFLECT(ReceivedData)
          'error check
@@ -273,7 +273,6 @@ Partial Public Class clsDMXface
    Public Function getUNITelementnames(ByRef DATA_ARRAY As _DMXFace_CONTENT) As COMM_ERRORS
       Dim ReceivedData As String = ""
       Dim err As COMM_ERRORS
-      Dim CMD As String = ""
 
       'Teilabschnitte lesen
       Dim i As Integer

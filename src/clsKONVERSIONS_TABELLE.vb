@@ -135,7 +135,6 @@ Public Class clsKONVERSIONS_TABELLE
     ''' lowRESPONSE and values above the last return highRESPONSE.
     ''' </summary>
     Public Function getTEXTfromVALUE(ByVal Value As Integer) As String
-        Dim RESULT_025 As String
         Dim scanIDX0 As Integer = 0
         Dim firstIDX0 As Integer = 0
         Dim newVALUE As Integer = 0
@@ -174,8 +173,7 @@ Public Class clsKONVERSIONS_TABELLE
             newVALUE = Value - TABELLE(firstIDX0).WERT
             Dim REALVAL As Single
             REALVAL = TABELLE(firstIDX0).asSINGLE + (newVALUE * PROPORTION)
-            RESULT_025 = roundOUTPUT(REALVAL) & " " & UNIT
-            Return RESULT_025
+            Return roundOUTPUT(REALVAL) & " " & UNIT
         ElseIf FUNKTION = 2 Then
             'SOFORT-SPRUNG-FUNKTION
             If Value < TABELLE(0).WERT Then

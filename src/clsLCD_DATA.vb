@@ -43,8 +43,8 @@ Public Class clsLCD_DATA
                         Dim SH_CHAN As UInt16 = Asc(DATA(2))
                         ' Byte 2 = 129 sets invert and a high part of 1, so with byte 8 = 16
                         ' SHOW_CHANNEL is 272.
-                        If CBool(SH_CHAN And CInt(128)) Then
-                            SH_CHAN = SH_CHAN And CInt(127)
+                        If CBool(SH_CHAN And 128) Then
+                            SH_CHAN = SH_CHAN And 127
                             .INVERT_SHOWVALUE = True
                         End If
                         ' Reads bytes 3 and 4.
@@ -91,16 +91,16 @@ Public Class clsLCD_DATA
                 OUTTEXT = OUTTEXT + Chr(.CONTROL_CHANNEL >> 8)
                 ' Shift binds tighter than And. Only 7 bits of the high part fit beside the invert
                 ' flag, so a SHOW_CHANNEL above 32767 loses its top bit.
-                Dim SH_CHAN As Byte = .SHOW_CHANNEL >> 8 And CByte(127)
-                If .INVERT_SHOWVALUE Then SH_CHAN = SH_CHAN Or CByte(128)
+                Dim SH_CHAN As Byte = .SHOW_CHANNEL >> 8 And 127
+                If .INVERT_SHOWVALUE Then SH_CHAN = SH_CHAN Or 128
                 OUTTEXT = OUTTEXT + Chr(SH_CHAN)
                 OUTTEXT = OUTTEXT + Chr(.LOCATION_Y >> 8)
                 OUTTEXT = OUTTEXT + Chr(.LOCATION_Y And 255)
 
                 OUTTEXT = OUTTEXT + Chr(.CONTROL_OBJECT)
-                OUTTEXT = OUTTEXT + Chr(.CONTROL_CHANNEL And CInt(255))
+                OUTTEXT = OUTTEXT + Chr(.CONTROL_CHANNEL And 255)
                 OUTTEXT = OUTTEXT + Chr(.SHOW_OBJECT)
-                OUTTEXT = OUTTEXT + Chr(.SHOW_CHANNEL And CInt(255))
+                OUTTEXT = OUTTEXT + Chr(.SHOW_CHANNEL And 255)
 
                 OUTTEXT = OUTTEXT + Chr(.COLOR_BASE)
                 OUTTEXT = OUTTEXT + Chr(.COLOR_BACK_NORMAL)

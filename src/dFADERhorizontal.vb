@@ -84,7 +84,6 @@ Public Class dFADERhorizontal
         End Get
     End Property
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim sf As StringFormat = New StringFormat()
         Dim bBr1 As New SolidBrush(Color.White)
         ' The caption sits 5 pixels below the vertical middle, for example 30 for a height of 50.
         Dim pozit As Integer = CInt(Me.Height / 2) + 5
@@ -105,7 +104,6 @@ Public Class dFADERhorizontal
             e.Graphics.DrawString(Me.Text, Me.Font, bBr1, (Me.SliderSize.Width + (Me.Width - 120)), pozit)
         End If
         bBr1.Dispose()
-        sf.Dispose()
 
         ' The caption is drawn before the base slider paints.
         MyBase.OnPaint(e)

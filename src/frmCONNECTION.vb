@@ -173,9 +173,7 @@ Public Class frmCONNECTION
     '--------------------------------------------------------------------
     Private Sub SCAN_BUS(ByVal PARENTnode As TreeNode, ByVal IDX As Integer)
         Dim N As TreeNode
-        Dim cnt As Integer     ' Count detected UsB devices
         Dim idx2 As Integer = 0
-        Dim adrstr As String = ""
 
         Dim ERR As COMM_ERRORS
         Dim BUSarr As _BUS_DEVICES_AVAILABLE

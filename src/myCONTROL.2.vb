@@ -438,8 +438,7 @@ Public Class myCONTROL
                                     ' one the range is 0 to 255.
                                     ctrlFADER(I).Minimum = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(0).WERT
                                     ctrlFADER(I).Maximum = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.TABELLE(4).WERT
-                                    Dim VALUEtext As String = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(ELEMnr - 1).VALUE)
-                                    ctrlFADER(I).Text = VALUEtext
+                                    ctrlFADER(I).Text = DMXface.DMX_Channels(ELEMnr - 1).PLUGIN.getTEXTfromVALUE(DMXface.DMX_Channels(ELEMnr - 1).VALUE)
                                 Else
                                     ctrlFADER(I).Minimum = 0
                                     ctrlFADER(I).Maximum = 255
@@ -713,8 +712,6 @@ Public Class myCONTROL
 
 
     Private Sub tmrSYSTEM_Tick(sender As Object, e As EventArgs) Handles tmrSYSTEM.Tick
-        Dim CONNECTEDindex As Integer = 0
-
         ' The idle counter grows by one timer interval per tick and stops at 15 * 1024 * 1024 =
         ' 15,728,640 ms, so it cannot overflow.
         If TIME_NO_ACTIVITY < 15 * 1024 * 1024 Then TIME_NO_ACTIVITY += tmrSYSTEM.Interval
@@ -822,8 +819,7 @@ Public Class myCONTROL
 
 
     Private Sub lbUHRZEIT_Click(sender As Object, e As EventArgs) Handles lbUHRZEIT.Click
-        Dim Result As COMM_ERRORS
-        Result = DMXface.setDATETIMEtoALL
+        DMXface.setDATETIMEtoALL()
         ' The clock is read back 250 ms after setting it, and the readout shows what the
         ' controller returned, not what was sent.
         Threading.Thread.Sleep(250)

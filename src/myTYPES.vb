@@ -458,9 +458,7 @@ Public Class _TIMER_DATA
     ''' </summary>
     Private Function TMtoSTRING(ByVal Indata As Integer, Optional ByVal LENGTH As Integer = 0) As String
         Dim result As String
-        Dim buffer As Integer
-        buffer = Indata
-        result = Hex(buffer)
+        result = Hex(Indata)
         If LENGTH > 0 Then
             While Len(result) < LENGTH
                 result = "0" & result

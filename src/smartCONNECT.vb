@@ -234,7 +234,7 @@ Module smartCONNECT
                                     'Register in spezifische Array überspielen
 
                                     Dim TRX As Integer = DMXfaceCONTENT.ELEMENT(GEN_ENR).ELEM_NR - 1
-                                    DMXface.loadTRIGGER(TRX).ToString()
+                                    DMXface.loadTRIGGER(TRX)
 
                                     DMXface.TRIGGER(TRX).TIMER.DATAtoREGISTERS()
                             End Select
@@ -337,11 +337,9 @@ Module smartCONNECT
             Case Is <= 0, Is > DMXface.PROGRAM.Count
                 Return 0
             Case 1 To 31
-                Dim newINT As Integer = INDATA + DMXface.BASEVALUES.FIRSTprogNR - 1
-                Return newINT
+                Return INDATA + DMXface.BASEVALUES.FIRSTprogNR - 1
             Case 32 To 56
-                Dim newINT As Integer = INDATA + DMXface.BASEVALUES.FIRSTprogNR2 - 32
-                Return newINT
+                Return INDATA + DMXface.BASEVALUES.FIRSTprogNR2 - 32
             Case Else
                 Return 0
         End Select
