@@ -215,7 +215,7 @@ Public Class INTERFACES
         INITIALIZE_DEVICES()
 
         ' Even when this function fails, COMMchannel refers to slot 0.
-        refCONNDATA.COMMchannel = CHANNEL(0)
+        refCONNDATA.COMMchannel = CHANNEL(CHANNELS.LMS_CONNECTOR)
         If Not refCONNDATA.Valid Then
             Return (-1)
         End If

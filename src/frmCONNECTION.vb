@@ -114,7 +114,7 @@ Public Class frmCONNECTION
                     COMM.CHANNEL(IDX).READconnectionDATA(CONNdata)
                     CONNdata.COMMchannel = COMM.CHANNEL(IDX)
                     CONNdata.BUSaddress = 0
-                    COMM.SAVEconnection(CONNdata, DATAPATH & "\lastCONNECTION.txt")
+                    COMM.SAVEconnection(CONNdata, DATAPATH & CONN_FILE_NAME)
                     attachDMXface()
                     RaiseEvent NEWconnectionSELECTED()
                     ' The form is hidden, not closed, because FormClosing cancels the close and
@@ -130,7 +130,7 @@ Public Class frmCONNECTION
                     COMM.CHANNEL(IDX).READconnectionDATA(CONNdata)
                     CONNdata.COMMchannel = COMM.CHANNEL(IDX)
                     CONNdata.BUSaddress = 0
-                    COMM.SAVEconnection(CONNdata, DATAPATH & "\lastCONNECTION.txt")
+                    COMM.SAVEconnection(CONNdata, DATAPATH & CONN_FILE_NAME)
                     attachDMXface()
                     RaiseEvent NEWconnectionSELECTED()
                     Me.Hide()
@@ -157,7 +157,7 @@ Public Class frmCONNECTION
                 COMM.CHANNEL(BA).READconnectionDATA(CONNdata)
                 CONNdata.COMMchannel = COMM.CHANNEL(BA)
                 CONNdata.BUSaddress = IDX
-                COMM.SAVEconnection(CONNdata, DATAPATH & "\lastCONNECTION.txt")
+                COMM.SAVEconnection(CONNdata, DATAPATH & CONN_FILE_NAME)
                 attachDMXface()
                 RaiseEvent NEWconnectionSELECTED()
                 Me.Hide()

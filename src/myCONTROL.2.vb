@@ -728,7 +728,7 @@ Public Class myCONTROL
             End If
             ' After 5000 ms of error time, twenty ticks at the 250 ms interval, the channel is
             ' closed and the counter restarts.
-            If TIME_COMM_HAS_ERROR >= 5 * 1000 Then
+            If TIME_COMM_HAS_ERROR >= INTERVALL_SYSTEM_RECONNECT_AT_COMM_ERROR Then
                 CONNdata.COMMchannel.devCLOSE()
                 TIME_COMM_HAS_ERROR = 0
                 lbONLINE.BackColor = System.Drawing.Color.Transparent

@@ -65,8 +65,8 @@ Module smartCONNECT
             End If
         Else
             'Anderfalls Sende-Objekt mit COMM_LMS_CONNECTOR ausrüsten
-            CONNdata.COMMchannel = COMM.CHANNEL(0)
-            DMXface.myCOMM = COMM.CHANNEL(0)
+            CONNdata.COMMchannel = COMM.CHANNEL(CHANNELS.LMS_CONNECTOR)
+            DMXface.myCOMM = COMM.CHANNEL(CHANNELS.LMS_CONNECTOR)
         End If
 
         'DMXface-Send-Thread erzeugen
