@@ -140,7 +140,7 @@ Public Class dBUTTON
             ' image is shown.
             If (_OFFimageFILE <> "") Then
                 Try
-                    Using temp As New Filestream((DATAPATH & "\" & _OFFimageFILE), FileMode.Open, FileAccess.Read)
+                    Using temp As New FileStream(DATAPATH & "\" & _OFFimageFILE, FileMode.Open, FileAccess.Read)
                         _OFFimage = New Bitmap(Image.FromStream(temp))
                     End Using
                 Catch ex As Exception
@@ -162,7 +162,7 @@ Public Class dBUTTON
             _ONimageFILE = value
             If (_ONimageFILE <> "") Then
                 Try
-                    Using temp As New Filestream(DATAPATH & "\" & _ONimageFILE, FileMode.Open, FileAccess.Read)
+                    Using temp As New FileStream(DATAPATH & "\" & _ONimageFILE, FileMode.Open, FileAccess.Read)
                         _ONimage = New Bitmap(Image.FromStream(temp))
                     End Using
                 Catch ex As Exception
@@ -183,9 +183,9 @@ Public Class dBUTTON
             ' The state is read back from BackColor, so setting BackColor directly changes what
             ' SWITCH reports. If ONcolor and OFFcolor are equal, it always reports on.
             If (Me.BackColor = _ONcolor) Then
-                Return TRUE
+                Return True
             Else
-                Return FALSE
+                Return False
             End If
         End Get
         Set(ByVal value As Boolean)
@@ -195,7 +195,7 @@ Public Class dBUTTON
             If value = True Then
                 Me.BackColor = _ONcolor
                 Me.BackgroundImage = _ONimage
-                Me.Text = replace(_ONTEXT, "[VALUE]", replaceVALUE)
+                Me.Text = Replace(_ONTEXT, "[VALUE]", replaceVALUE)
             Else
                 Me.BackColor = _OFFcolor
                 Me.BackgroundImage = _OFFimage
