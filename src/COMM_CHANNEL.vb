@@ -455,9 +455,7 @@ Public Class COMM_CHANNEL
 
         End While
 
-        STRINGofHEX = NEWSTR
-
-        Return STRINGofHEX
+        Return NEWSTR
     End Function
 
     Public Function SEND(ByVal DATEN As String, ByRef RESP As String, ByVal Timeout As Integer, ByVal BUSADDRESS As Integer) As COMM_ERRORS
@@ -787,8 +785,7 @@ Public Class COMM_CHANNEL
                 'connection schliessen flag setzen auf Closed
                 If usbHANDLE >= 0 Then
                     Try
-                        Dim ERR As COMM_ERRORS
-                        ERR = FT_Close(usbHANDLE)
+                        FT_Close(usbHANDLE)
                     Catch
                         'close error=> no recovery because sensless 'error info??
                     End Try

@@ -173,10 +173,9 @@ Partial Public Class clsDMXface
 
                 ReDim PROGRAM(sprungMARK - 1)
 
-                Dim dmfv As Single = (smartCONNECT.DMXface.Version)
                 ' The case order matters. Exactly 5.11 gets 4 bytes in 6 lines, 5.12 and above get
                 ' 8 bytes in 6 lines, and everything else gets 4 bytes in 4 lines.
-                Select Case dmfv
+                Select Case smartCONNECT.DMXface.Version
                     Case 5.11F
                         BASEVALUES.PROGRAM_BYTES = 4
                         BASEVALUES.PROGRAM_LINES = 6

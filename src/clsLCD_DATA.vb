@@ -49,9 +49,9 @@ Public Class clsLCD_DATA
                         End If
                         ' Reads bytes 3 and 4.
                         .LOCATION_Y = STRtoWORD(DATA, 4)
-                        .CONTROL_OBJECT = CType((Asc(DATA(5))), _ELEMENT_TYPES)
+                        .CONTROL_OBJECT = CType(Asc(DATA(5)), _ELEMENT_TYPES)
                         .CONTROL_CHANNEL = Asc(DATA(6)) : .CONTROL_CHANNEL += (CC_CHAN << 8)
-                        .SHOW_OBJECT = CType((Asc(DATA(7))), _ELEMENT_TYPES)
+                        .SHOW_OBJECT = CType(Asc(DATA(7)), _ELEMENT_TYPES)
                         .SHOW_CHANNEL = Asc(DATA(8)) : .SHOW_CHANNEL += (SH_CHAN << 8)
 
                         .COLOR_BASE = Asc(DATA(9))

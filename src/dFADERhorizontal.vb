@@ -257,8 +257,7 @@ Public Class dFADERhorizontal
             ScaleColor = value
             ' The inactive bar uses half the brightness of each channel, for example white gives
             ' 128, 128, 128.
-            Dim linieCOL As Color = Color.FromArgb(value.R * 0.5, value.G * 0.5, value.B * 0.5)
-            InactiveBarColor = linieCOL
+            InactiveBarColor = Color.FromArgb(value.R * 0.5, value.G * 0.5, value.B * 0.5)
             ActiveBarColor = value
         End Set
     End Property

@@ -22,7 +22,6 @@ Public Class frmCONNECTION
     '--------------------------------------------------------------------
     Sub SCAN_CONNECTIONS()
         Dim N As TreeNode
-        Dim cnt As Integer     ' Count detected UsB devices
         Dim idx As Integer = 0
         lbINFO.Text = "Scanning"
         endTIMER()
@@ -34,7 +33,7 @@ Public Class frmCONNECTION
         DMXface.LCD_SEND_SHUTUP(20)
         DMXface.LCD_SEND_SHUTUP(20)
 
-        cnt = COMM.GET_DEVICES(CONNECTION_TYPE.GET_USBandLAN)
+        COMM.GET_DEVICES(CONNECTION_TYPE.GET_USBandLAN)
         If COMM.countALL > 0 Then
             For idx = 0 To COMM.countALL - 1
                 N = tvCONNECTIONS.Nodes.Add(COMM.CHANNEL(idx).genPORTNAME(False))
@@ -89,7 +88,6 @@ Public Class frmCONNECTION
 
         Dim BA As Integer
         Dim IDX As Integer
-        Dim str As String
         ' Only mouse selections are acted on. A selection made by code or by the keyboard is
         ' cleared and ignored, so opening a channel never starts without a click.
         If e.Action.ToString.ToUpper <> "BYMOUSE" Then
@@ -100,8 +98,7 @@ Public Class frmCONNECTION
         ' Node names are "IDX" plus a channel index or "ADR" plus a bus address, so the first
         ' three characters pick the branch. Nodes added by cmdCONNECT_Click carry a bare number
         ' and match neither case.
-        str = Mid(e.Node.Name, 1, 3)
-        Select Case str
+        Select Case Mid(e.Node.Name, 1, 3)
 
             Case "IDX"
                 '-----------------------------------------------------

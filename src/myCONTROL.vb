@@ -895,8 +895,7 @@ Public Class myCONTROL
         Dim ELEMENTnr_INDEX As Integer = Val(sender.name)
 
         Dim INDEX As Integer = DMXfaceCONTENT.ELEMENT(ELEMENTnr_INDEX).ELEM_NR
-        Dim ELEM_TYPE = DMXfaceCONTENT.ELEMENT(ELEMENTnr_INDEX).ELEM_TYPE
-        Select Case ELEM_TYPE
+        Select Case DMXfaceCONTENT.ELEMENT(ELEMENTnr_INDEX).ELEM_TYPE
             Case _ELEMENT_TYPES.DMX_CHANNEL
                 Dim limitOFF As Integer = 0
                 If IsNothing(DMXface.DMX_Channels(INDEX - 1).PLUGIN) = False Then limitOFF = DMXface.DMX_Channels(INDEX - 1).PLUGIN.TABELLE(0).WERT

@@ -186,7 +186,6 @@ Module smartCONNECT
         Dim DT As Integer = 0
         Dim DMXsendDATA As String = ""
         Dim RETdata As String = ""
-        Dim COMMSTATUS As COMM_ERRORS = COMM_ERRORS.OK
 
         COMM_THREAD_CTRL = _COMM_THREAD_CONTROL.ONLINE
         COMM_THREAD_STATUS = _COMM_THREAD_CONTROL.ONLINE
