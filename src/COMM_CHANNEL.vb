@@ -911,8 +911,8 @@ Public Class COMM_CHANNEL
                     ' Text and bytes are converted with code page 1252 here and in devRECEIVE,
                     ' the code page of Chr and Asc, so every byte value 0 to 255 goes out and
                     ' comes back as one character.
-                    Dim OUTacsi() As Byte = System.Text.Encoding.GetEncoding(1252).GetBytes(DATA)
-                    STREAM.Write(OUTacsi, 0, OUTacsi.Length)
+                    Dim TXbytes() As Byte = System.Text.Encoding.GetEncoding(1252).GetBytes(DATA)
+                    STREAM.Write(TXbytes, 0, TXbytes.Length)
                     devRETURNCODE = COMM_ERRORS.OK
                     Return COMM_ERRORS.OK
 
