@@ -508,7 +508,7 @@ Partial Public Class clsDMXface
         Dim tIDX As Integer
         Dim COMMAND As String
         tIDX = CInt(INDEX)
-        COMMAND = Chr(&H1A) & Chr(&H1) & Chr(tIDX) & LCD_DATA.STRINGfromLCD(CInt(INDEX))
+        COMMAND = Chr(&H1A) & Chr(&H1) & Chr(tIDX) & LCD_DATA.STRINGfromLCD(tIDX)
         RESULT = myCOMM.SEND(COMMAND, LCD_DATA_String, 1000, myBUSADDRESS)
         ' After the upload, pages 0-7 get the &H02 refresh command with timeout 0. This happens
         ' over USB, or over LAN when not in ECP mode. Only the upload result is returned.
